@@ -253,10 +253,10 @@ Partial Public Class frmConfig
             ' the wait is not exact. For example, Timer 100.6 gives start 101, and WaitSeconds(2)
             ' ends once Timer passes 103, after about 2.4 s. Timer 100.4 gives start 100, ending
             ' after about 1.6 s.
-            Dim sngStartTime As Double = CInt(Timer)
+            Dim sngStartTime As Double = CInt(DateAndTime.Timer)
             ' This is a busy loop on the calling thread with no message pumping, so a form calling
             ' it stays unresponsive for the whole wait.
-            Do Until Timer - sngStartTime > intWaitSecond
+            Do Until DateAndTime.Timer - sngStartTime > intWaitSecond
                 intDummy = intDummy + intDummy
             Loop
             Return True

@@ -10,10 +10,6 @@ Imports System.Runtime.InteropServices
 Partial Public Class frmConfig
     Inherits System.Windows.Forms.Form
 
-    <DllImport("shell32.dll")> Public Shared Function FindExecutable(ByVal lpFile As String, ByVal lpDirectory As String, ByVal lpResult As StringBuilder) As Int32
-
-    End Function
-
     Private Sub WatchDecryptFiles()
         Try
             ' The timer stays off during the pass so ticks cannot start a second pass over the
@@ -428,11 +424,11 @@ Partial Public Class frmConfig
     Private Sub HoldTimeByFileSize(ByVal intFileSize As Integer)
         Try
             Dim lngHoldTime As Integer = 0
-            Dim lngStartTime As Double = CInt(Timer)
+            Dim lngStartTime As Double = CInt(DateAndTime.Timer)
             ' The wait is intFileSize / 10,000,000 seconds, measured from a start time rounded to
             ' a whole second. For example, 50,000,000 bytes gives about 5 seconds. Timer counts
             ' seconds since midnight.
-            While Timer - lngStartTime <= intFileSize / 10000000
+            While DateAndTime.Timer - lngStartTime <= intFileSize / 10000000
                 lngHoldTime += lngHoldTime
             End While
         Catch exNcl As Exception

@@ -133,14 +133,6 @@ Partial Public Class frmConfig
 #End Region
 
 #Region " [外部DLL宣言部] "
-    ''' <summary>
-    ''' A Declare without Ansi, Unicode or Auto marshals strings as ANSI, so the ANSI entry point is
-    ''' called. lpResult must already have room for a full path before the call. A return value of
-    ''' 32 or less means failure.
-    ''' </summary>
-    Public Declare Function FindExecutable Lib "shell32.dll" _
-    (ByVal lpFile As String, ByVal lpDirectory As String, _
-    ByVal lpResult As System.Text.StringBuilder) As Integer
 
 #End Region
 
