@@ -563,6 +563,7 @@ Partial Public Class frmConfig
                     .NotifyFilter = IO.NotifyFilters.DirectoryName Or IO.NotifyFilters.FileName Or IO.NotifyFilters.Attributes Or IO.NotifyFilters.LastWrite Or IO.NotifyFilters.CreationTime Or IO.NotifyFilters.Security
                     AddHandler .Changed, AddressOf OnDecryptFolderChanged
                     AddHandler .Created, AddressOf OnDecryptFolderChanged
+                    AddHandler .Renamed, AddressOf OnRenamedDecryptFolder
                     .EnableRaisingEvents = True
                 End With
             End If

@@ -111,11 +111,10 @@ Partial Public Class frmConfig
             intScreenBottom = intScreenTop + rctWorkingArea.Height - 50
 
             intWindowLeft = CInt(GetSetting("AutoCrypto", "WindowPosition", "Left", "0"))
-            ' Registry value names are not case-sensitive, so "top" reads the value saved as
-            ' "Top". A missing value gives 0, which the clamp moves to the working area's corner.
+            ' A missing value gives 0, which the clamp moves to the working area's corner.
             ' A non-numeric value makes CInt throw, and the empty Catch leaves the designer
             ' position.
-            intWindowTop = CInt(GetSetting("AutoCrypto", "WindowPosition", "top", "0"))
+            intWindowTop = CInt(GetSetting("AutoCrypto", "WindowPosition", "Top", "0"))
 
             If intWindowLeft < intScreenLeft Then
                 intWindowLeft = intScreenLeft

@@ -107,12 +107,13 @@ Partial Public Class frmConfig
     End Function
 
     ''' <summary>
-    ''' Any NT-based Windows reports a string containing this text. Other platforms return False.
+    ''' Any NT-based Windows reports a string containing this text; Mono on Unix has the same
+    ''' watching and process functions. Other platforms return False.
     ''' </summary>
     Public Function IsSupportOS() As Boolean
 
         Dim strOSFrame As String = Environment.OSVersion.ToString
-        If InStr(strOSFrame, "Microsoft Windows NT") > 0 Then
+        If InStr(strOSFrame, "Microsoft Windows NT") > 0 OrElse Environment.OSVersion.Platform = PlatformID.Unix Then
             Return True
         Else
             Return False

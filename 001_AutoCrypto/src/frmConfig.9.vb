@@ -637,21 +637,21 @@ Partial Public Class frmConfig
 
             strSystem = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
             ' Drops the last segment of the system folder, e.g. "C:\Windows\System32" gives
-            ' "C:\Windows".
-            strWindows = Mid(strSystem, 1, InStrRev(strSystem, System.IO.Path.DirectorySeparatorChar) - 1)
+            ' "C:\Windows". A special folder this OS does not have ("") is not checked.
+            If strSystem <> "" Then strWindows = Mid(strSystem, 1, InStrRev(strSystem, System.IO.Path.DirectorySeparatorChar) - 1)
 
             strDiskRoot = "C:\"
 
             If strPath = strDiskRoot Then
                 strMesBefore = "Cドライブ全体"
                 blnWatchDeny = False
-            ElseIf IsDupeString(strProgFiles, strPath) Then
+            ElseIf strProgFiles <> "" AndAlso IsDupeString(strProgFiles, strPath) Then
                 strMesBefore = strProgFiles
                 blnWatchDeny = False
             ElseIf Mid(strPath, 1, 2) = System.IO.Path.DirectorySeparatorChar & System.IO.Path.DirectorySeparatorChar Then
                 strMesBefore = "ネットワークコンピュータ"
                 blnWatchDeny = False
-            ElseIf IsDupeString(strWindows, strPath) Then
+            ElseIf strWindows <> "" AndAlso IsDupeString(strWindows, strPath) Then
 
                 Dim strDesktop As String
 
@@ -716,17 +716,17 @@ Partial Public Class frmConfig
             strProgFiles = System.Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles)
 
             strSystem = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
-            strWindows = Mid(strSystem, 1, InStrRev(strSystem, System.IO.Path.DirectorySeparatorChar) - 1)
+            If strSystem <> "" Then strWindows = Mid(strSystem, 1, InStrRev(strSystem, System.IO.Path.DirectorySeparatorChar) - 1)
 
             strDiskRoot = "C:\"
 
-            If InStr(strFullPath, strProgFiles, CompareMethod.Binary) > 0 Then
+            If strProgFiles <> "" AndAlso InStr(strFullPath, strProgFiles, CompareMethod.Binary) > 0 Then
                 strMesReason = "「プログラムファイル」フォルダにあるファイルは暗号化できません"
                 blnEncAllow = False
             ElseIf strFullPath = strSystem Then
                 strMesReason = "「システム」フォルダにあるファイルは暗号化できません"
                 blnEncAllow = False
-            ElseIf InStr(strFullPath, strWindows, CompareMethod.Binary) > 0 Then
+            ElseIf strWindows <> "" AndAlso InStr(strFullPath, strWindows, CompareMethod.Binary) > 0 Then
                 Dim strDesktop As String
 
                 strPrivateDocuments = System.Environment.GetFolderPath(Environment.SpecialFolder.Personal)
