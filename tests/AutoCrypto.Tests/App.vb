@@ -1,0 +1,73 @@
+Imports AutoCrypto
+
+''' <summary>
+''' Starts frmConfig as clsStartUp.Main does (licence/trial, key ring, config folder, mode), with
+''' the start-up prompts answered: no licence key, prompt kept, trial message closed.
+''' </summary>
+Public Module App
+
+    Public ReadOnly Home As String = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
+    Public ReadOnly KeyRing As String = Path.Combine(Home, "AutoCrypto", "ACKeyRing")
+    Public ReadOnly UserFolder As String = Path.Combine(Home, "AutoCrypto")
+    Public ReadOnly WatchFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "暗号化")
+
+    Public Function StartDialogs() As Dialogs
+        Return New Dialogs().Answer("ライセンスキーを入力しますか", "No").Answer("ライセンス認証の画面を表示しないように", "No").Answer("試用期間は", "OK")
+    End Function
+
+    Public Function Start(ByVal mode As Integer) As frmConfig
+        Dim sec As New frmConfig()
+        sec.strCurrentDirectory = Path.GetDirectoryName(GetType(frmConfig).Assembly.Location)
+        If sec.AllowStartWatch() = False Then sec.blnAllowAllFunction = False
+        sec.strAppUser = Environment.UserName
+        sec.strKeyRing = sec.GetKeyRing()
+        sec.strConfigFolder = sec.GetConfigFolder()
+        sec.intStartMode = mode
+        If mode = 0 Then
+            sec.Show()
+        Else
+            Assert.Equal(2, sec.GetPreparationStatus())
+        End If
+        Return sec
+    End Function
+
+    ''' <summary>Quits the settings window through File > 終了.</summary>
+    Public Sub Quit(ByVal sec As frmConfig, ByVal d As Dialogs)
+        d.Answer("終了しますか", "Yes")
+        sec.mnuQuit.PerformClick()
+        sec.Dispose()
+    End Sub
+
+    Public Function NewWorkFolder() As String
+        Dim strFolder As String = Path.Combine(Path.GetTempPath(), "actest-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(strFolder)
+        Return strFolder
+    End Function
+
+    ''' <summary>Lets the form's events and timers run for the given time.</summary>
+    Public Sub Pump(ByVal intMilliseconds As Integer)
+        Dim dteEnd As Date = Now.AddMilliseconds(intMilliseconds)
+        Do While Now < dteEnd
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
+End Module
+
+''' <summary>The first-run setup, done once for the whole run by the program itself.</summary>
+Public Class Installed
+    Public ReadOnly Setup As Dialogs
+
+    Public Sub New()
+        Setup = StartDialogs().Answer("公開鍵が見つかりません", "Yes").Answer("コンテナを作成", "OK").Answer("設定が完了しました", "OK")
+        Using Setup
+            Quit(Start(0), Setup)
+        End Using
+    End Sub
+End Class
+
+<CollectionDefinition("program")>
+Public Class ProgramCollection
+    Implements ICollectionFixture(Of Installed)
+End Class
