@@ -1,0 +1,131 @@
+Imports AutoCrypto
+Imports System.Diagnostics
+
+''' <summary>The command-line forms, each started as clsStartUp.Main starts its mode.</summary>
+<Collection("program")>
+Public Class CommandLineTests
+
+    Public Sub New(ByVal fixture As Installed)
+    End Sub
+
+    Private Shared Function Encrypt(ByVal strPath As String) As Boolean
+        Using d As Dialogs = StartDialogs()
+            Dim sec As frmConfig = Start(3)
+            Dim blnResult As Boolean = sec.EncryptFile(strPath, False, True)
+            sec.Dispose()
+            Assert.Empty(d.Unexpected)
+            Return blnResult
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub EncryptThenDecryptGivesBackTheSameBytes()
+        Dim strFolder As String = NewWorkFolder()
+        Dim strPlain As String = Path.Combine(strFolder, "data.bin")
+        Dim bytData(70000) As Byte
+        Call New Random(7).NextBytes(bytData)
+        File.WriteAllBytes(strPlain, bytData)
+
+        Assert.True(Encrypt(strPlain))
+        Assert.False(File.Exists(strPlain))
+        Assert.NotEqual(bytData, File.ReadAllBytes(strPlain & ".cry"))
+
+        Using d As Dialogs = StartDialogs().Password("ユーザー認証", "password")
+            Dim sec As frmConfig = Start(2)
+            Assert.True(sec.DecryptFile(strPlain & ".cry", sec.blnHoldSourceDec))
+            sec.Dispose()
+            Assert.Empty(d.Unexpected)
+        End Using
+        Assert.Equal(bytData, File.ReadAllBytes(strPlain))
+    End Sub
+
+    <Fact>
+    Public Sub WrongKeyShowsTheRetryDialogAndWritesNothing()
+        Dim strFolder As String = NewWorkFolder()
+        Dim strForeignKey As String = Path.Combine(strFolder, "foreign.dat")
+        Dim strPlain As String = Path.Combine(strFolder, "other.txt")
+        File.WriteAllText(strPlain, "made with someone else's key")
+        Dim crp As New clsCrypto("Rijndael")
+        Assert.True(crp.CreateSaltIVFile(strForeignKey))
+        crp.SaltIVFile = strForeignKey
+        crp.Password = "abcd1234"
+        Assert.True(crp.EncryptData(strPlain, strPlain & ".cry", True))
+        File.Delete(strPlain)
+
+        Using d As Dialogs = StartDialogs().Password("ユーザー認証", "password") _
+                .Handle(Of frmPassword)("復号化再試行", Sub(f) f.btnCancel.PerformClick())
+            Dim sec As frmConfig = Start(2)
+            Assert.False(sec.DecryptFile(strPlain & ".cry", sec.blnHoldSourceDec))
+            sec.Dispose()
+            Assert.Equal(1, d.Texts("AutoCrypto_復号化再試行"))
+            Assert.Empty(d.Unexpected)
+        End Using
+        Assert.False(File.Exists(strPlain))
+        Assert.Empty(Directory.GetFiles(UserFolder, "*other.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub AFileListIsEncryptedOrDecryptedByState()
+        Dim strFolder As String = NewWorkFolder()
+        Dim strA As String = Path.Combine(strFolder, "a.txt")
+        Dim strB As String = Path.Combine(strFolder, "b.txt")
+        File.WriteAllText(strA, "first")
+        File.WriteAllText(strB, "second")
+        Assert.True(Encrypt(strB))
+
+        Using d As Dialogs = StartDialogs().Password("ユーザー認証", "password")
+            Dim sec As frmConfig = Start(4)
+            For Each strFile As String In {strA, strB & ".cry"}
+                If sec.IsEncrypted(strFile) = False Then
+                    sec.EncryptFile(strFile, False, True)
+                Else
+                    sec.DecryptFile(strFile, sec.blnHoldSourceDec)
+                End If
+            Next
+            sec.Dispose()
+            Assert.Empty(d.Unexpected)
+        End Using
+        Assert.True(File.Exists(strA & ".cry"))
+        Assert.False(File.Exists(strA))
+        Assert.Equal("second", File.ReadAllText(strB))
+    End Sub
+
+    <Fact>
+    Public Sub OpenRunsTheAssociatedProgramAndReencryptsTheChange()
+        Dim strFolder As String = NewWorkFolder()
+        Dim strPlain As String = Path.Combine(strFolder, "note.txt")
+        File.WriteAllText(strPlain, "plain note" & vbLf)
+        Assert.True(Encrypt(strPlain))
+        Associate(strFolder, "text/plain", "sleep 3; echo edited >> ""$1""")
+
+        Using d As Dialogs = StartDialogs().Password("ユーザー認証", "password")
+            Dim sec As frmConfig = Start(1)
+            sec.strFilePathForDecryptOpen = strPlain & ".cry"
+            Assert.True(sec.DecryptOpen(strPlain & ".cry"))
+            Pump(2000)
+            sec.Dispose()
+            Assert.Empty(d.Unexpected)
+        End Using
+        Assert.False(File.Exists(strPlain))
+
+        Using d As Dialogs = StartDialogs().Password("ユーザー認証", "password")
+            Dim sec As frmConfig = Start(2)
+            Assert.True(sec.DecryptFile(strPlain & ".cry", True))
+            sec.Dispose()
+        End Using
+        Assert.Equal("plain note" & vbLf & "edited" & vbLf, File.ReadAllText(strPlain))
+    End Sub
+
+    ''' <summary>Makes a small program of the test's the one xdg-mime associates with the type.</summary>
+    Public Shared Function Associate(ByVal strFolder As String, ByVal strMime As String, ByVal strScript As String) As String
+        Dim strProgram As String = Path.Combine(strFolder, "actest-open")
+        File.WriteAllText(strProgram, "#!/bin/sh" & vbLf & strScript & vbLf)
+        Process.Start("chmod", "+x """ & strProgram & """").WaitForExit()
+        Dim strApps As String = Path.Combine(Home, ".local", "share", "applications")
+        Directory.CreateDirectory(strApps)
+        File.WriteAllText(Path.Combine(strApps, "actest-open.desktop"), "[Desktop Entry]" & vbLf & "Type=Application" & vbLf & "Name=actest" & vbLf & "Exec=" & strProgram & " %f" & vbLf & "MimeType=" & strMime & ";" & vbLf)
+        Process.Start("xdg-mime", "default actest-open.desktop " & strMime).WaitForExit()
+        Return strProgram
+    End Function
+
+End Class
