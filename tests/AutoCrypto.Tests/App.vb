@@ -18,6 +18,7 @@ Public Module App
     Public Function Start(ByVal mode As Integer) As frmConfig
         Dim sec As New frmConfig()
         sec.strCurrentDirectory = Path.GetDirectoryName(GetType(frmConfig).Assembly.Location)
+        ChDir(sec.strCurrentDirectory)
         If sec.AllowStartWatch() = False Then sec.blnAllowAllFunction = False
         sec.strAppUser = Environment.UserName
         sec.strKeyRing = sec.GetKeyRing()

@@ -58,6 +58,16 @@ Public Class Dialogs
         Return Me
     End Function
 
+    ''' <summary>The folder dialog given (Browse For Folder) returns path with OK.</summary>
+    Public Function Folder(ByVal dialog As FolderBrowserDialog, ByVal path As String) As Dialogs
+        rules.Add(New KeyValuePair(Of String, Func(Of Form, Boolean))("Browse For Folder",
+            Function(f)
+                GetType(FolderBrowserDialog).GetField("selectedPath", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(dialog, path)
+                Return Press(f, "OK")
+            End Function))
+        Return Me
+    End Function
+
     Public Function Texts(ByVal match As String) As Integer
         Return Seen.FindAll(Function(s) s.Contains(match)).Count
     End Function
