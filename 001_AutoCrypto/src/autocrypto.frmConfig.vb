@@ -70,7 +70,7 @@ Partial Public Class frmConfig
                                 crpCrypto.ExportEncSaltIVFileWithPswd(strFileName, strXMLPubKey)    '公開鍵で共通鍵を暗号化してエクスポート
                                 MsgBox("エクスポート成功!" & vbCrLf & "公開鍵:" & strKey & vbCrLf & "出力先:" & strFileName)
                             Else
-                                MsgBox("使用する鍵'" & strCurrentKeyFile & "'が鍵ホルダにありません。処理を中止します。")
+                                MsgBox("使用する鍵'" & strKey & "'が鍵ホルダにありません。処理を中止します。")
                             End If
                         End If
                     End If
