@@ -69,9 +69,8 @@ Partial Public Class frmConfig
             Else
                 blnRetry = False
             End If
-            ' A value saved with CStr(Boolean) is "True" or "False", which IsNumeric rejects, so
-            ' this flag keeps its current value unless the stored text is numeric.
-            If IsNumeric(strConfigParam(11)) Then
+            ' Saved with CStr(Boolean) as "True" or "False", like the flags around it.
+            If strConfigParam(11) <> "" Then
                 blnAuthoErrAllowance = CBool(strConfigParam(11))
             End If
             If IsNumeric(strConfigParam(12)) Then
