@@ -278,6 +278,7 @@ Partial Public Class frmConfig
                     chkShowUncryptMsg.Checked = blnShowUncryptMsg
                     chkHoldSourceDec.Checked = blnHoldSourceDec
                     chkWaitForExitProcess.Checked = blnWaitForExitProcess
+                    chkEscapeUserCheck.Checked = blnEscapeUserCheck
                     tbxAppUser.Text = strAppUser
                     lblLastAuthoTime.Text = CStr(dteLastAuthoTime)
                     Call LoadTwoColumnListView(lstAutoCrypt, strAutoCryptFileData, strAutoCryptKeyData)
