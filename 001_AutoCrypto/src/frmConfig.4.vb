@@ -674,8 +674,8 @@ Partial Public Class frmConfig
                         If File.Exists(strKeyRing & System.IO.Path.DirectorySeparatorChar & c_ConfigKey) Then
                             File.Delete(strKeyRing & System.IO.Path.DirectorySeparatorChar & c_ConfigKey)
                         End If
-                        If File.Exists(strConfigFolder & System.IO.Path.DirectorySeparatorChar & strConfigFile) Then
-                            File.Delete(strConfigFolder & System.IO.Path.DirectorySeparatorChar & strConfigFile)
+                        If File.Exists(strConfigFile) Then
+                            File.Delete(strConfigFile)
                         End If
                         If blnWatching Then
                             EndFileWatch()
