@@ -126,6 +126,8 @@ Partial Public Class frmConfig
             ElseIf intWindowTop > intScreenBottom Then
                 intWindowTop = intScreenBottom
             End If
+            ' Mono centres a CenterScreen form after Load, over the restored position.
+            Me.StartPosition = FormStartPosition.Manual
             Me.Left = intWindowLeft
             Me.Top = intWindowTop
         Catch Ex As Exception
