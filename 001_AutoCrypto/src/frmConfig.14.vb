@@ -338,13 +338,15 @@ Partial Public Class frmConfig
 
             If strPassword <> "" Then
                 ' A shared password is changed in both fields so the two stay equal. A split one
-                ' changes only the user password.
+                ' changes only the user password, and is saved at once, since the button is also
+                ' usable while the settings are locked and neither lock nor quit saves then.
                 If strConfigPassword = strUserPassword Then
                     strUserPassword = strPassword
                     strConfigPassword = strPassword
                     MsgBox("パスワードを変更しました。")
                 Else
                     strUserPassword = strPassword
+                    SaveConfigALL()
                     MsgBox("ユーザーパスワードを変更しました。")
                 End If
             End If
