@@ -572,9 +572,14 @@ Partial Public Class frmConfig
     Private Sub mnuHelp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuHelp.Click
         Try
             ' A relative path is resolved against the current working directory. Process.Start
-            ' opens it with the associated program.
+            ' opens it with the associated program; Mono's shell execute does not reach xdg-open
+            ' for a document, so on Unix the page is handed to xdg-open itself.
             If File.Exists("AutoCryptoHELP.htm") Then
-                Process.Start("AutoCryptoHELP.htm")
+                If Environment.OSVersion.Platform = PlatformID.Unix Then
+                    Process.Start("xdg-open", "AutoCryptoHELP.htm")
+                Else
+                    Process.Start("AutoCryptoHELP.htm")
+                End If
             Else
                 MsgBox("ヘルプファイルが見つかりません")
             End If
