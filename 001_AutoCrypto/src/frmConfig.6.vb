@@ -774,8 +774,10 @@ Partial Public Class frmConfig
     '復号化の実行
     'In  :assing  [OUT] 成否
     'In  :blnHoldSource[OUT] 復号元ファイル消去
+    'In  :blnUseKey     [IN] True→Key使用 False→パスワード
     Private Function DecryptExecution(ByVal strFullPath As String, _
-                                      ByVal blnHoldSource As Boolean) As Boolean
+                                      ByVal blnHoldSource As Boolean, _
+                                      ByVal blnUseKey As Boolean) As Boolean
         Try
             Dim strFileName As String
             Dim strPlaneFileName As String
@@ -806,8 +808,7 @@ Partial Public Class frmConfig
                 strTempFilePath = strUserFolder & Path.DirectorySeparatorChar & strRandomHead & strPlaneFileName
             End If
 
-            ' Key or password mode comes from the field blnUseKeyFile, not from a parameter.
-            If crpCrypto.DecryptData(strFullPath, strTempFilePath, blnUseKeyFile) Then
+            If crpCrypto.DecryptData(strFullPath, strTempFilePath, blnUseKey) Then
                 If SwapFiles(strFullPath, strTempFilePath, blnHoldSource, True) = False Then
                     DecryptExecution = False
                     '一時ファイル削除

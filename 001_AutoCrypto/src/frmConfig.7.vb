@@ -88,7 +88,7 @@ Partial Public Class frmConfig
 
             ' The files are swapped only after decryption succeeds. On any failure the partial
             ' output is deleted, so no half-written plain file is left in the user folder.
-            If crpCrypto.DecryptData(strFullPath, strOutputPath, blnUseKeyFile) Then
+            If crpCrypto.DecryptData(strFullPath, strOutputPath, True) Then
                 If SwapFiles(strFullPath, strOutputPath, blnHoldSource, True) Then
                     blnResult = True
                 Else
@@ -187,7 +187,7 @@ Partial Public Class frmConfig
                 SaveSetting("AutoCrypto", c_DecryptFilesSubKey, strPlaneFilePath, CStr(dtmExpireFile))
             End If
 
-            If DecryptExecution(strFullPath, blnHoldSource) Then
+            If DecryptExecution(strFullPath, blnHoldSource, True) Then
                 intResult = 0
             Else
                 intResult = 1
@@ -388,7 +388,7 @@ Partial Public Class frmConfig
 
             '復号化を実行する
             If DecryptExecution(
-                strFullPath, blnHoldSource) Then
+                strFullPath, blnHoldSource, blnUseKeyFile) Then
                 intResult = 0
             Else
                 intResult = 1
