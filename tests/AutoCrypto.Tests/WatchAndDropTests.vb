@@ -217,7 +217,7 @@ Public Class WatchAndDropTests
         Dim strDecrypt As String = NewWorkFolder()
         Using d As Dialogs = StartDialogs()
             Dim sec3 As frmConfig = Start(3)
-            For Each strName As String In {"saved", "renamed", "timed"}
+            For Each strName As String In {"saved", "renamed", "timed", "raised"}
                 File.WriteAllText(Path.Combine(strWork, strName & ".txt"), strName)
                 Assert.True(sec3.EncryptFile(Path.Combine(strWork, strName & ".txt"), False, True))
             Next
@@ -250,6 +250,12 @@ Public Class WatchAndDropTests
             Assert.True(WaitFor(Function() File.Exists(Path.Combine(strDecrypt, "timed.txt"))))
 
             sec.btnWatchEnd.PerformClick()
+            ' Mono reports a rename as Created; the Renamed event that Windows raises has its own
+            ' handler on the decrypt folder's watcher.
+            File.Copy(Path.Combine(strWork, "raised.txt.cry"), Path.Combine(strDecrypt, "raised.txt.cry"))
+            GetType(FileSystemWatcher).GetMethod("OnRenamed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+                .Invoke(sec.fswWatcherD, {New RenamedEventArgs(WatcherChangeTypes.Renamed, strDecrypt, "raised.txt.cry", "raised.tmp")})
+            Assert.True(WaitFor(Function() File.Exists(Path.Combine(strDecrypt, "raised.txt"))))
             sec.chkTimerWatch.Checked = False
             sec.chkPwdKey.Checked = False
             sec.btnDecryptFolderClear.PerformClick()
@@ -259,7 +265,7 @@ Public Class WatchAndDropTests
             Quit(sec, d)
             Assert.Empty(d.Unexpected)
         End Using
-        For Each strName As String In {"saved", "renamed", "timed"}
+        For Each strName As String In {"saved", "renamed", "timed", "raised"}
             Assert.Equal(strName, File.ReadAllText(Path.Combine(strDecrypt, strName & ".txt")))
             Assert.False(File.Exists(Path.Combine(strDecrypt, strName & ".txt.cry")))
         Next
