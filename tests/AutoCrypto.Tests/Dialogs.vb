@@ -73,7 +73,10 @@ Public Class Dialogs
     End Function
 
     Private Sub OnTick(ByVal sender As Object, ByVal e As EventArgs)
-        For Each f As Form In New ArrayList(Application.OpenForms)
+        ' The newest form first, so a message box shown over a dialog is answered before it.
+        Dim forms As New ArrayList(Application.OpenForms)
+        forms.Reverse()
+        For Each f As Form In forms
             If Not f.Modal OrElse Not f.Visible Then Continue For
             Dim text As String = f.Text & "|" & MessageText(f)
             Seen.Add(text)
