@@ -45,6 +45,13 @@ Public Module App
         Return strFolder
     End Function
 
+    ''' <summary>Selects the list's items whose text is strText and no others.</summary>
+    Public Sub SelectItem(ByVal lst As ListView, ByVal strText As String)
+        For Each item As ListViewItem In lst.Items
+            item.Selected = (item.Text = strText)
+        Next
+    End Sub
+
     ''' <summary>Lets the form's events and timers run for the given time.</summary>
     Public Sub Pump(ByVal intMilliseconds As Integer)
         Dim dteEnd As Date = Now.AddMilliseconds(intMilliseconds)

@@ -279,12 +279,6 @@ Public Class KeysTests
         Return Nothing
     End Function
 
-    Private Shared Sub SelectItem(ByVal lst As ListView, ByVal strText As String)
-        For Each item As ListViewItem In lst.Items
-            item.Selected = (item.Text = strText)
-        Next
-    End Sub
-
     Private Shared Sub Unregister(ByVal sec As frmConfig, ByVal strKey As String)
         Using d As Dialogs = New Dialogs().Answer("選択した鍵の登録を解除しますか", "Yes")
             sec.tbcConfig.SelectedTab = sec.tbpKey

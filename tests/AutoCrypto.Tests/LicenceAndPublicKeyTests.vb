@@ -114,7 +114,7 @@ Public Class LicenceAndPublicKeyTests
     ''' <summary>The exported public key of a partner's key, read back from strExportFile.</summary>
     Private Function Exported(ByVal sec As frmConfig, ByVal strKey As String) As String
         If File.Exists(strExportFile) Then File.Delete(strExportFile)
-        SelectKey(sec, strKey)
+        SelectItem(sec.lstPubKeyList, strKey)
         sec.btnExportPubKey.PerformClick()
         Return File.ReadAllText(strExportFile).TrimEnd()
     End Function
@@ -126,12 +126,6 @@ Public Class LicenceAndPublicKeyTests
         Next
         Return strList
     End Function
-
-    Private Shared Sub SelectKey(ByVal sec As frmConfig, ByVal strKey As String)
-        For Each item As ListViewItem In sec.lstPubKeyList.Items
-            item.Selected = (item.Text = strKey)
-        Next
-    End Sub
 
     ''' <summary>Deletes every partner's key through the delete button, as the tests found the list.</summary>
     Private Shared Sub DeleteAll(ByVal sec As frmConfig)
@@ -207,7 +201,7 @@ Public Class LicenceAndPublicKeyTests
             sec.btnImportPubKey.PerformClick()
             Assert.Equal("taro=clip;", Listed(sec))
             Clipboard.SetDataObject("-")
-            SelectKey(sec, "taro")
+            SelectItem(sec.lstPubKeyList, "taro")
             sec.btnExportPubKey.PerformClick()
             Assert.Equal(strXml, Clipboard.GetText())
             DeleteAll(sec)
@@ -221,7 +215,7 @@ Public Class LicenceAndPublicKeyTests
         Using d As Dialogs = KeyDialogs()
             Dim sec As frmConfig = OpenKeys()
             ImportFromFile(sec, strXml, "alice", "A")
-            SelectKey(sec, "alice")
+            SelectItem(sec.lstPubKeyList, "alice")
             strName = "alice2"
             strDetail = "A2"
             sec.btnEditPubKey.PerformClick()
@@ -245,7 +239,7 @@ Public Class LicenceAndPublicKeyTests
             ImportFromFile(sec, strXmlA, "a", "A")
             ImportFromFile(sec, PartnerKey(), "b", "B")
             ImportFromFile(sec, strXmlC, "c", "C")
-            SelectKey(sec, "b")
+            SelectItem(sec.lstPubKeyList, "b")
             sec.btnDeletePubKey.PerformClick()
             LockAndQuit(sec, d)
         End Using
