@@ -462,6 +462,8 @@ Partial Public Class frmConfig
                 strCurrentKeyFile = frmPswd.cbxDecryptKey.Text
                 If strCurrentKeyFile = frmPswd.strPasswordKey Then
                     blnUseKey = False
+                Else
+                    blnUseKey = True
                 End If
 
                 intClosingMode = frmPswd.intClosingMode

@@ -40,28 +40,44 @@ Public Class CommandLineTests
     End Sub
 
     <Fact>
-    Public Sub WrongKeyShowsTheRetryDialogAndWritesNothing()
-        Dim strFolder As String = NewWorkFolder()
-        Dim strForeignKey As String = Path.Combine(strFolder, "foreign.dat")
-        Dim strPlain As String = Path.Combine(strFolder, "other.txt")
-        File.WriteAllText(strPlain, "made with someone else's key")
+    Public Sub WrongKeyShowsTheRetryDialogWhichTakesAPasswordThenTheRightKey()
+        Dim strPlain As String = Path.Combine(NewWorkFolder(), "other.txt")
+        File.WriteAllText(strPlain, "made with another key password")
         Dim crp As New clsCrypto("Rijndael")
-        Assert.True(crp.CreateSaltIVFile(strForeignKey))
-        crp.SaltIVFile = strForeignKey
+        crp.SaltIVFile = Path.Combine(KeyRing, Environment.UserName & ".dat")
         crp.Password = "abcd1234"
         Assert.True(crp.EncryptData(strPlain, strPlain & ".cry", True))
         File.Delete(strPlain)
 
+        ' First try: the password entry (なし) with a password. Second: the key with its password
+        ' typed. A third try is cancelled.
+        Dim intTries As Integer = 0
+        Dim blnWroteNothing As Boolean = False
         Using d As Dialogs = StartDialogs().Password("ユーザー認証", "password") _
-                .Handle(Of frmPassword)("復号化再試行", Sub(f) f.btnCancel.PerformClick())
+                .Handle(Of frmPassword)("復号化再試行",
+                    Sub(f)
+                        intTries += 1
+                        If intTries = 1 Then
+                            f.cbxDecryptKey.Text = f.strPasswordKey
+                        ElseIf intTries = 2 Then
+                            blnWroteNothing = Not File.Exists(strPlain) AndAlso Directory.GetFiles(UserFolder, "*other.txt").Length = 0
+                            f.cbxDecryptKey.Text = Environment.UserName & ".dat"
+                            f.btnInputPswd.PerformClick()
+                        Else
+                            f.btnCancel.PerformClick()
+                            Return
+                        End If
+                        f.tbxPasswordCheck.Text = "abcd1234"
+                        f.btnOK.PerformClick()
+                    End Sub)
             Dim sec As frmConfig = Start(2)
-            Assert.False(sec.DecryptFile(strPlain & ".cry", sec.blnHoldSourceDec))
+            Assert.True(sec.DecryptFile(strPlain & ".cry", sec.blnHoldSourceDec))
             sec.Dispose()
-            Assert.Equal(1, d.Texts("AutoCrypto_復号化再試行"))
             Assert.Empty(d.Unexpected)
         End Using
-        Assert.False(File.Exists(strPlain))
-        Assert.Empty(Directory.GetFiles(UserFolder, "*other.txt"))
+        Assert.Equal(2, intTries)
+        Assert.True(blnWroteNothing)
+        Assert.Equal("made with another key password", File.ReadAllText(strPlain))
     End Sub
 
     <Fact>
