@@ -557,7 +557,7 @@ Partial Public Class frmConfig
             WatchEncryptFiles()
 
             If strDecryptFolder <> "" Then  '一時保存での復号
-                If Directory.Exists(strWatchFolder) Then
+                If Directory.Exists(strDecryptFolder) Then
                     If blnTimerWatch = True Then
                         If intCountSleep >= intCountDriveWatchSleep Then
                             DecryptFilesInFolder(strDecryptFolder, False)

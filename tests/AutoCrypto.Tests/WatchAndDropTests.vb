@@ -242,12 +242,16 @@ Public Class WatchAndDropTests
             File.Move(Path.Combine(strDecrypt, "renamed.cry"), Path.Combine(strDecrypt, "renamed.txt.cry"))
             Assert.True(WaitFor(Function() File.Exists(Path.Combine(strDecrypt, "renamed.txt"))))
 
-            ' 「タイマーで監視」: change events are left alone and the timer decrypts.
+            ' 「タイマーで監視」: change events are left alone and the timer decrypts, also while
+            ' the watch folder is away.
             sec.btnWatchEnd.PerformClick()
             sec.chkTimerWatch.Checked = True
             sec.btnWatchStart.PerformClick()
+            Directory.Move(WatchFolder, WatchFolder & "-away")
             File.Copy(Path.Combine(strWork, "timed.txt.cry"), Path.Combine(strDecrypt, "timed.txt.cry"))
-            Assert.True(WaitFor(Function() File.Exists(Path.Combine(strDecrypt, "timed.txt"))))
+            Dim blnTimed As Boolean = WaitFor(Function() File.Exists(Path.Combine(strDecrypt, "timed.txt")))
+            Directory.Move(WatchFolder & "-away", WatchFolder)
+            Assert.True(blnTimed)
 
             sec.btnWatchEnd.PerformClick()
             ' Mono reports a rename as Created; the Renamed event that Windows raises has its own
