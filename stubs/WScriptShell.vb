@@ -1,7 +1,7 @@
 ' Stand-in for the Windows Script Host shell (COM ProgId "WScript.Shell"), which this machine does
 ' not have: CreateObject("WScript.Shell") makes this class. Only the members ShortcutMaker calls are
 ' here. Save writes the shortcut as a freedesktop desktop entry, this machine's kind of shortcut,
-' at the path given, holding what was set.
+' at the path given, holding what was set; a .exe target is started through Mono.
 Option Explicit On
 
 Imports System.IO
@@ -37,7 +37,12 @@ Public Class WshShortcut
         stbEntry.AppendLine("Type=Application")
         stbEntry.AppendLine("Name=" & Path.GetFileNameWithoutExtension(strFullName))
         stbEntry.AppendLine("Comment=" & Description)
-        stbEntry.AppendLine("Exec=""" & TargetPath & """ %F")
+        Dim strExec As String = """" & TargetPath & """"
+        ' A .exe runs here through Mono, with Windows paths allowed, as bin/AutoCrypto starts it.
+        If TargetPath.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) Then
+            strExec = "env MONO_IOMAP=all mono " & strExec
+        End If
+        stbEntry.AppendLine("Exec=" & strExec & " %F")
         stbEntry.AppendLine("Path=" & WorkingDirectory)
         stbEntry.AppendLine("Icon=" & IconLocation)
         stbEntry.AppendLine("X-WindowStyle=" & WindowStyle)

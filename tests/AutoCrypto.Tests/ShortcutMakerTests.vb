@@ -27,7 +27,7 @@ Public Class ShortcutMakerTests
             Assert.Empty(d.Unexpected)
         End Using
         Dim strEntry As String = File.ReadAllText(strLink)
-        Assert.Contains("Exec=""" & Path.Combine(strBinFolder, "AutoCrypto.exe") & """", strEntry)
+        Assert.Contains("Exec=env MONO_IOMAP=all mono """ & Path.Combine(strBinFolder, "AutoCrypto.exe") & """ %F", strEntry)
         Assert.Contains("Comment=自動暗号化ツール", strEntry)
     End Sub
 
