@@ -252,7 +252,7 @@ Partial Public Class frmConfig
     ''' </summary>
     Private strDefaultKey As String = ""
     Private strAutoCryptFileData As String
-    Private strAutoCryptKeyData As String
+    Private strAutoCryptKeyData As String = ""
     Private strConfigPassword As String
     Private strKeyFileData As String
     Private strPasswordData As String

@@ -63,14 +63,28 @@ Public Module App
 
 End Module
 
-''' <summary>The first-run setup, done once for the whole run by the program itself.</summary>
+''' <summary>
+''' The first-run setup, done once for the whole run by the program itself. That first session,
+''' which has read no settings file, also creates a key and unregisters it.
+''' </summary>
 Public Class Installed
     Public ReadOnly Setup As Dialogs
 
     Public Sub New()
-        Setup = StartDialogs().Answer("公開鍵が見つかりません", "Yes").Answer("コンテナを作成", "OK").Answer("設定が完了しました", "OK")
+        Setup = StartDialogs().Answer("公開鍵が見つかりません", "Yes").Answer("コンテナを作成", "OK").Answer("設定が完了しました", "OK") _
+            .Password("ユーザー認証", "password").Answer("鍵パスワードを自動生成しますか", "Yes").Answer("鍵を作成しました", "OK") _
+            .Answer("選択した鍵の登録を解除しますか", "Yes")
         Using Setup
-            Quit(Start(0), Setup)
+            Dim sec As frmConfig = Start(0)
+            sec.btnUnlock.PerformClick()
+            sec.tbcConfig.SelectedTab = sec.tbpKey
+            sec.chkAdvanced.Checked = True
+            sec.tbxKeyFileName.Text = "firstkey"
+            sec.btnCreateKey.PerformClick()
+            SelectItem(sec.lstKeyList, "firstkey.dat")
+            sec.btnDeleteKey.PerformClick()
+            sec.btnUnlock.PerformClick()
+            Quit(sec, Setup)
         End Using
     End Sub
 End Class

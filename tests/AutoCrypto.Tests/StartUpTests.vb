@@ -30,6 +30,9 @@ Public Class StartUpTests
         Assert.True(File.Exists(Path.Combine(KeyRing, Environment.UserName & ".dat")))
         Assert.True(File.Exists(Path.Combine(UserFolder, Environment.UserName & ".cry")))
         Assert.True(Directory.Exists(WatchFolder))
+        ' The key made and unregistered in that first session keeps its file, with no error box.
+        Assert.Equal(1, installed.Setup.Texts("選択した鍵の登録を解除しますか"))
+        Assert.True(File.Exists(Path.Combine(KeyRing, "firstkey.dat")))
 
         ' The next start reads the settings back and starts watching by itself.
         Using d As Dialogs = StartDialogs()
