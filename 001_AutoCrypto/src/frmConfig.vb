@@ -308,9 +308,11 @@ Partial Public Class frmConfig
     ''' Managed components are released only when disposing is True, that is, through Dispose rather
     ''' than finalization. components stays Nothing when the designer added no component, and the
     ''' check covers that case. MyBase.Dispose always runs so the form's own handle is released.
+    ''' The tray icon is disposed by name too: Mono's NotifyIcon does not join components.
     ''' </summary>
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso components IsNot Nothing Then
+            nicConfig.Dispose()
             components.Dispose()
         End If
         MyBase.Dispose(disposing)
