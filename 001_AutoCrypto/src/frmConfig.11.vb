@@ -278,7 +278,7 @@ Partial Public Class frmConfig
                     If MsgBox(strMessage, vbYesNo, Me.Text) = MsgBoxResult.No Then blnExit = True
                 End While
             End If
-        Catch ex As ArgumentException
+        Catch ex As Exception
             MsgBox(ex.Message, vbCritical, "鍵ファイルインポートエラー")
         End Try
     End Sub
@@ -350,9 +350,8 @@ Partial Public Class frmConfig
                                 MsgBox("パスワードを取得できません。手入力してください")
                                 strPassword = GetPasswordFromDialog()
                                 If Strings.Len(strPassword) <> 8 Then
-                                    ' Any file already at the target path is removed before giving
-                                    ' up.
-                                    If File.Exists(strCurrentKeyPath) Then File.Delete(strCurrentKeyPath)
+                                    ' Nothing has been written to the target path yet, so a file
+                                    ' already there is left as it is.
                                     Return False
                                 End If
                             End If
@@ -372,8 +371,10 @@ Partial Public Class frmConfig
                             End If
                         End If
                         ' Both the plain and encrypted branches meet here, and registration only
-                        ' happens if the file ended up in the key folder.
-                        If Not File.Exists(strCurrentKeyPath) Then
+                        ' happens if the file ended up in the key folder with its password. A key
+                        ' already in the folder whose password entry was cancelled or mistyped is
+                        ' not registered.
+                        If Not File.Exists(strCurrentKeyPath) OrElse strPassword = "" Then
                             MsgBox("鍵のインポートに失敗しました。" & vbNewLine &
                             "失敗が続く場合は、鍵がこわれている可能性があります。",
                          vbOKOnly, "鍵インポート失敗")
@@ -401,7 +402,7 @@ Partial Public Class frmConfig
                     End If
                 End If
             End With
-        Catch ex As ArgumentException
+        Catch ex As Exception
             MsgBox(ex.Message, vbCritical, "鍵インポートエラー")
         End Try
     End Function
@@ -453,6 +454,7 @@ Partial Public Class frmConfig
                     End If
                 End If
             Next
+            Return True
         Catch ex As ArgumentException
             MsgBox(ex.Message, vbCritical, "鍵ホルダコピーエラー")
         End Try

@@ -1,5 +1,6 @@
 Imports AutoCrypto
 Imports System.Security.Cryptography
+Imports System.Diagnostics
 
 ''' <summary>
 ''' The key jobs of the settings window (鍵の管理 and 自動処理 tabs), each done through its buttons
@@ -169,6 +170,61 @@ Public Class KeysTests
         End Using
         Assert.Null(PasswordOf(sec, "theirs.dat"))
         Assert.False(File.Exists(Path.Combine(KeyRing, "theirs.dat")))
+        LockAndQuit(sec)
+    End Sub
+
+    ''' <summary>
+    ''' A cancelled password entry registers nothing and leaves the key ring's files alone, and a
+    ''' copy into the key ring that fails is reported, not thrown.
+    ''' </summary>
+    <Fact>
+    Public Sub ACancelledOrFailedImportRegistersNothingAndKeepsTheKeyRingsFiles()
+        Dim strFolder As String = NewWorkFolder()
+        Dim crp As New clsCrypto("Rijndael")
+        Dim strInRing As String = Path.Combine(KeyRing, "inring.dat")
+        Dim strUnregistered As String = Path.Combine(KeyRing, "strayed.dat")
+        Assert.True(crp.CreateSaltIVFile(strInRing))
+        Assert.True(crp.CreateSaltIVFile(strUnregistered))
+        Dim bytUnregistered() As Byte = File.ReadAllBytes(strUnregistered)
+        Assert.True(crp.CreateSaltIVFile(Path.Combine(strFolder, "plain.dat")))
+        crp.SaltIVFile = Path.Combine(strFolder, "plain.dat")
+        crp.Password = "abcd1234"
+        Using rsa As New RSACryptoServiceProvider()
+            crp.ExportEncSaltIVFileWithPswd(Path.Combine(strFolder, "strayed.dat"), rsa.ToXmlString(False))
+        End Using
+        ' The copy into the key ring fails: its target is a link to a folder that does not exist.
+        Assert.True(crp.CreateSaltIVFile(Path.Combine(strFolder, "clash.dat")))
+        Process.Start("ln", "-s /nonexistent/clash.dat """ & Path.Combine(KeyRing, "clash.dat") & """").WaitForExit()
+        Dim sec As frmConfig = StartUnlocked()
+        Try
+            Using d As Dialogs = ImportDialogs(strInRing).Answer("この鍵は暗号化されていません", "OK") _
+                    .Handle(Of frmPassword)("鍵インポート", Sub(f) f.btnCancel.PerformClick()).Answer("鍵のインポートに失敗しました", "OK")
+                sec.btnImportKey.PerformClick()
+                Assert.Empty(d.Unexpected)
+            End Using
+            Assert.Null(PasswordOf(sec, "inring.dat"))
+            Assert.True(File.Exists(strInRing))
+
+            Using d As Dialogs = ImportDialogs(Path.Combine(strFolder, "strayed.dat")).Answer("パスワードを取得できません", "OK") _
+                    .Handle(Of frmPassword)("鍵インポート", Sub(f) f.btnCancel.PerformClick())
+                sec.btnImportKey.PerformClick()
+                Assert.Empty(d.Unexpected)
+            End Using
+            Assert.Null(PasswordOf(sec, "strayed.dat"))
+            Assert.Equal(bytUnregistered, File.ReadAllBytes(strUnregistered))
+
+            Using d As Dialogs = ImportDialogs(Path.Combine(strFolder, "clash.dat")).Answer("この鍵は暗号化されていません", "OK") _
+                    .Password("鍵インポート", "abcd1234").Answer("鍵インポートエラー", "OK")
+                sec.btnImportKey.PerformClick()
+                Assert.Equal(1, d.Texts("鍵インポートエラー"))
+                Assert.Empty(d.Unexpected)
+            End Using
+            Assert.Null(PasswordOf(sec, "clash.dat"))
+        Finally
+            File.Delete(strInRing)
+            File.Delete(strUnregistered)
+            File.Delete(Path.Combine(KeyRing, "clash.dat"))
+        End Try
         LockAndQuit(sec)
     End Sub
 #End Region
