@@ -116,6 +116,12 @@ Partial Public Class frmConfig
                 tbxAutoCryptFile.Focus()
                 Return
             End If
+            ' The rules are stored as comma-separated lists, so a comma would split the name.
+            If InStr(strAutoFile, ",") > 0 Then
+                MsgBox("ファイル名に「,」は使用できません")
+                tbxAutoCryptFile.Focus()
+                Return
+            End If
             ' Matching is by prefix, so a short registered name matches many more files; the user
             ' must confirm before names under 7 characters are accepted.
             If Len(strAutoFile) < 7 Then

@@ -279,6 +279,14 @@ Public Class KeysTests
         AddRule(sec, "alpha-file", "alphakey.dat")
         AddRule(sec, "bravo-file", "bravokey.dat")
         DeleteRule(sec, "alpha-file")
+        ' The rules are kept as comma-separated lists, so a name with a comma is refused.
+        Using d As Dialogs = New Dialogs().Answer("は使用できません", "OK")
+            sec.tbxAutoCryptFile.Text = "charlie,file"
+            sec.cbxAutoCryptKey.SelectedItem = "alphakey.dat"
+            sec.btnRegAutoCrypt.PerformClick()
+            Assert.Equal(1, d.Texts("ファイル名に「,」は使用できません"))
+            Assert.Empty(d.Unexpected)
+        End Using
         LockAndQuit(sec)
 
         sec = StartUnlocked()
