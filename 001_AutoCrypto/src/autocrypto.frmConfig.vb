@@ -196,7 +196,8 @@ Partial Public Class frmConfig
                 .Dispose()
 
                 '公開鍵登録
-                If Not strExContainerName = "" Then
+                ' Only an accepted dialog registers; closing it keeps the default name in the box.
+                If .intClosingMode = 1 And Not strExContainerName = "" Then
                     ' The user's own container name is refused, so an imported key cannot take it.
                     If strExContainerName = strContainerName Then
                         MsgBox("あなたの公開鍵と同じ名前ではインポートできません。")
@@ -210,7 +211,7 @@ Partial Public Class frmConfig
                         End If
                     End If
                 Else
-                    ' An empty name ends the import without a message.
+                    ' An empty name or a cancelled dialog ends the import without a message.
                     Return False
                 End If
             End With

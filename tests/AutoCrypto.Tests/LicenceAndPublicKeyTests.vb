@@ -253,6 +253,39 @@ Public Class LicenceAndPublicKeyTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Closing the import dialog cancels the import, although its name box still offers the name
+    ''' used last.
+    ''' </summary>
+    <Fact>
+    Public Sub AClosedImportDialogRegistersNothing()
+        Dim intShown As Integer = 0
+        Using d As Dialogs = StartDialogs().Password("ユーザー認証", "password").Answer("インポートしますか", "Yes") _
+                .Answer("選択した公開鍵を削除しますか", "Yes") _
+                .Handle(Of frmPassword)("公開鍵インポート",
+                    Sub(f)
+                        intShown += 1
+                        If intShown = 1 Then
+                            f.tbxPassword.Text = "jiro"
+                            f.tbxPasswordCheck.Text = "first"
+                            f.btnOK.PerformClick()
+                        Else
+                            f.Close()
+                        End If
+                    End Sub)
+            Dim sec As frmConfig = OpenKeys()
+            sec.chkPubKeyFile.Checked = False
+            Clipboard.SetDataObject(PartnerKey())
+            sec.btnImportPubKey.PerformClick()
+            DeleteAll(sec)
+            Clipboard.SetDataObject(PartnerKey())
+            sec.btnImportPubKey.PerformClick()
+            Assert.Equal(2, intShown)
+            Assert.Equal("", Listed(sec))
+            LockAndQuit(sec, d)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub APartnersKeyIsNotTakenUnderOurOwnKeyName()
         Clipboard.SetDataObject(PartnerKey())
