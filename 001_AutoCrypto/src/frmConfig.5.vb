@@ -500,7 +500,8 @@ Partial Public Class frmConfig
             Next
             For Each strCurrentFolder In System.IO.Directory.GetDirectories(strFolderPath)
                 'フォルダ内のフォルダ
-                Call EncryptFilesInFolder(strCurrentFolder)
+                ' A stop asked for inside a subfolder ends the whole folder too.
+                If EncryptFilesInFolder(strCurrentFolder) = False Then Return False
             Next
             Return True
         Catch ex As Exception
@@ -553,7 +554,9 @@ Partial Public Class frmConfig
             Next
             For Each strCurrentFolder In System.IO.Directory.GetDirectories(strFolderPath)
                 'フォルダ内のフォルダ
-                Call DecryptFilesInFolder(strCurrentFolder, blnShowMsg)
+                ' A stop asked for inside a subfolder ends the whole folder too; the silent pass
+                ' goes on with the other subfolders.
+                If DecryptFilesInFolder(strCurrentFolder, blnShowMsg) = False AndAlso blnShowMsg Then Return False
             Next
             Return True
         Catch ex As Exception

@@ -96,6 +96,44 @@ Public Class WatchAndDropTests
     End Sub
 
     ''' <summary>
+    ''' Answering No to 「処理を続行しますか」 for a file in a subfolder stops the dropped folder
+    ''' too, which then reports its failure.
+    ''' </summary>
+    <Fact>
+    Public Sub AStopInASubfolderStopsTheDroppedFolder()
+        Dim strFolder As String = NewWorkFolder()
+        Dim strSub As String = Path.Combine(strFolder, "sub")
+        Directory.CreateDirectory(strSub)
+        ' A hidden file is not encrypted; a file made with another key password is not decrypted.
+        File.WriteAllText(Path.Combine(strSub, ".hidden"), "hidden")
+        Dim crp As New clsCrypto("Rijndael")
+        crp.SaltIVFile = Path.Combine(KeyRing, Environment.UserName & ".dat")
+        crp.Password = "abcd1234"
+        File.WriteAllText(Path.Combine(strFolder, "other.txt"), "other")
+        Assert.True(crp.EncryptData(Path.Combine(strFolder, "other.txt"), Path.Combine(strSub, "other.txt.cry"), True))
+        File.Delete(Path.Combine(strFolder, "other.txt"))
+
+        Dim sec As frmConfig
+        Using d As Dialogs = StartDialogs().Answer("フォルダ内のファイルを一括処理します", "Yes").Answer("一括暗号化確認", "OK") _
+                .Answer("の暗号化に失敗しました。処理を続行しますか", "No").Answer("フォルダで暗号化に失敗しました", "No")
+            sec = Start(0)
+            Drop(sec, strFolder)
+            Assert.Equal(1, d.Texts("フォルダで暗号化に失敗しました"))
+            Assert.Empty(d.Unexpected)
+        End Using
+
+        Using d As Dialogs = New Dialogs().Answer("フォルダ内のファイルを一括処理します", "No").Password("ユーザー認証", "password") _
+                .Answer("バックアップの推奨", "OK").Answer("一括復号化確認", "OK") _
+                .Handle(Of frmPassword)("復号化再試行", Sub(f) f.btnCancel.PerformClick()) _
+                .Answer("の復号化に失敗しました。処理を続行しますか", "No").Answer("フォルダで復号化に失敗しました", "No")
+            Drop(sec, strFolder)
+            Quit(sec, d)
+            Assert.Equal(1, d.Texts("フォルダで復号化に失敗しました"))
+            Assert.Empty(d.Unexpected)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The folder confirmation promises keys chosen automatically, so ticking 「パスワードだけで
     ''' 暗号化/復号化」 for file drops must not turn folder decryption into password decryption.
     ''' </summary>
