@@ -620,7 +620,7 @@ Partial Public Class frmConfig
 
     Private Sub btnFolderClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFolderClear.Click
         Try
-            If intStartMode = 0 And GetSubKeyValue(c_TempWatchFolderSubKey) = "1" Then
+            If intStartMode = 0 And GetSubKeyValue(c_TempWatchInstanceSubKey) = "1" Then
                 MsgBox("別途監視中なので変更出来ません")
                 Exit Sub
             End If
@@ -639,7 +639,7 @@ Partial Public Class frmConfig
 
     Private Sub btnDriveClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDriveClear.Click
         Try
-            If intStartMode = 0 And GetSubKeyValue(c_TempWatchFolderSubKey) = "1" Then
+            If intStartMode = 0 And GetSubKeyValue(c_TempWatchInstanceSubKey) = "1" Then
                 MsgBox("別途監視中なので変更出来ません")
                 Exit Sub
             End If

@@ -161,7 +161,7 @@ Partial Public Class frmConfig
     Private Sub btnDecryptFolder_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDecryptFolder.Click
         ' And, not AndAlso, so the registry value is read even when intStartMode is not 0. A value
         ' of "1" blocks the change.
-        If intStartMode = 0 And GetSubKeyValue(c_TempWatchFolderSubKey) = "1" Then
+        If intStartMode = 0 And GetSubKeyValue(c_TempWatchInstanceSubKey) = "1" Then
             MsgBox("別途監視中なので変更出来ません")
             Exit Sub
         End If
@@ -192,7 +192,7 @@ Partial Public Class frmConfig
                 If WatchFolderCheck(.SelectedPath, True) = False Then Exit Sub
 
                 'このフォルダが監視フォルダだと困る
-                If IsDupeString(strWatchFolder, .SelectedPath) = True Then
+                If IsDupeString(.SelectedPath, strWatchFolder) = True Then
                     MsgBox("選択した'" & .SelectedPath & "'は" & vbCrLf & "監視フォルダ'" & strWatchFolder & "'と競合しています")
                     Exit Sub
                 End If
@@ -218,7 +218,7 @@ Partial Public Class frmConfig
 
     Private Sub btnDecryptFolderClear_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDecryptFolderClear.Click
         Try
-            If intStartMode = 0 And GetSubKeyValue(c_TempWatchFolderSubKey) = "1" Then
+            If intStartMode = 0 And GetSubKeyValue(c_TempWatchInstanceSubKey) = "1" Then
                 MsgBox("別途監視中なので変更出来ません")
                 Exit Sub
             End If

@@ -486,9 +486,9 @@ Partial Public Class frmConfig
     End Function
 
     Private Sub btnWatchFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnWatchFolder.Click
-        ' Changing is blocked only when started in mode 0 while the stored temp watch folder value
+        ' Changing is blocked only when started in mode 0 while the temporary watch instance flag
         ' is "1". And does not short-circuit, so the registry value is read in every mode.
-        If intStartMode = 0 And GetSubKeyValue(c_TempWatchFolderSubKey) = "1" Then
+        If intStartMode = 0 And GetSubKeyValue(c_TempWatchInstanceSubKey) = "1" Then
             MsgBox("別途監視中なので変更出来ません")
         Else
             With fdlgWatchFolder
@@ -520,7 +520,7 @@ Partial Public Class frmConfig
     End Sub
 
     Private Sub btnWatchDrive_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnWatchDrive.Click
-        If intStartMode = 0 And GetSubKeyValue(c_TempWatchFolderSubKey) = "1" Then
+        If intStartMode = 0 And GetSubKeyValue(c_TempWatchInstanceSubKey) = "1" Then
             MsgBox("別途監視中なので変更出来ません")
         Else
             With fdlgWatchFolder
@@ -530,7 +530,7 @@ Partial Public Class frmConfig
                     If Not WatchFolderCheck(.SelectedPath, True) Then
                         Exit Sub
                     End If
-                    If IsDupeString(strWatchFolder, .SelectedPath) Then
+                    If IsDupeString(.SelectedPath, strWatchFolder) Then
                         MsgBox("選択した'" + .SelectedPath + "'は" + vbCrLf + "監視フォルダ'" + strWatchFolder + "'と競合しています")
                     Else
                         If IsDupeString(.SelectedPath, strDecryptFolder) Then

@@ -164,13 +164,23 @@ Public Class WatchAndDropTests
 
         Dim sec As frmConfig
         Using d As Dialogs = StartDialogs().Password("ユーザー認証", "password").Answer("フォルダ監視を解除しますか", "Yes") _
-                .Answer("監視フォルダをリセットしますか", "Yes").Answer("監視フォルダを変更しました", "OK").Answer("フォルダ監視を開始しますか", "Yes")
+                .Answer("監視フォルダをリセットしますか", "Yes").Answer("監視フォルダを変更しました", "OK").Answer("フォルダ監視を開始しますか", "Yes") _
+                .Answer("監視ドライブを変更しました", "OK").Answer("監視ドライブをリセットしますか", "Yes") _
+                .Answer("復号化フォルダを変更しました", "OK").Answer("復号化フォルダをリセットしますか", "Yes")
             sec = Start(0)
             d.Folder(sec.fdlgWatchFolder, strFolder)
             sec.btnUnlock.PerformClick()
             sec.btnWatchEnd.PerformClick()
             sec.btnFolderClear.PerformClick()
             Assert.Equal("", sec.tbxWatchFolder.Text)
+            ' With no watch folder, a watch drive or a decrypt folder conflicts with none.
+            sec.btnWatchDrive.PerformClick()
+            Assert.Equal(strFolder, sec.tbxWatchDrive.Text)
+            sec.btnDriveClear.PerformClick()
+            sec.btnDecryptFolder.PerformClick()
+            Assert.Equal(strFolder, sec.tbxDecryptFolder.Text)
+            sec.btnDecryptFolderClear.PerformClick()
+            Assert.Equal("", sec.tbxDecryptFolder.Text)
             sec.btnWatchFolder.PerformClick()
             sec.btnWatchStart.PerformClick()
             Assert.Equal("AutoCrypto_監視中", sec.Text)
