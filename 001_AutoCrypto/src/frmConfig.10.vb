@@ -407,6 +407,9 @@ Partial Public Class frmConfig
                     .Path = strWatchFolder
                     .IncludeSubdirectories = True
                     .NotifyFilter = IO.NotifyFilters.DirectoryName Or IO.NotifyFilters.FileName Or IO.NotifyFilters.Attributes Or IO.NotifyFilters.LastWrite Or IO.NotifyFilters.CreationTime Or IO.NotifyFilters.Security
+                    ' Each start hands the events on once, however often watching restarts.
+                    RemoveHandler .Changed, AddressOf OnChanged
+                    RemoveHandler .Created, AddressOf OnChanged
                     AddHandler .Changed, AddressOf OnChanged
                     AddHandler .Created, AddressOf OnChanged
                     ' The watched folder is stored under this mode's key so other instances can
@@ -499,6 +502,9 @@ Partial Public Class frmConfig
                     ' reported here.
                     .NotifyFilter = IO.NotifyFilters.FileName Or IO.NotifyFilters.Attributes Or _
                         IO.NotifyFilters.LastWrite Or IO.NotifyFilters.CreationTime
+                    ' Each start hands the events on once, however often watching restarts.
+                    RemoveHandler .Changed, AddressOf OnChanged
+                    RemoveHandler .Created, AddressOf OnChanged
                     AddHandler .Changed, AddressOf OnChanged
                     AddHandler .Created, AddressOf OnChanged
                     .EnableRaisingEvents = True
@@ -561,6 +567,9 @@ Partial Public Class frmConfig
                     .Path = strDecryptFolder
                     .IncludeSubdirectories = True
                     .NotifyFilter = IO.NotifyFilters.DirectoryName Or IO.NotifyFilters.FileName Or IO.NotifyFilters.Attributes Or IO.NotifyFilters.LastWrite Or IO.NotifyFilters.CreationTime Or IO.NotifyFilters.Security
+                    RemoveHandler .Changed, AddressOf OnDecryptFolderChanged
+                    RemoveHandler .Created, AddressOf OnDecryptFolderChanged
+                    RemoveHandler .Renamed, AddressOf OnRenamedDecryptFolder
                     AddHandler .Changed, AddressOf OnDecryptFolderChanged
                     AddHandler .Created, AddressOf OnDecryptFolderChanged
                     AddHandler .Renamed, AddressOf OnRenamedDecryptFolder

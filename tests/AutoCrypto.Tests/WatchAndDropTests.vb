@@ -18,6 +18,17 @@ Public Class WatchAndDropTests
         GetType(Control).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(sec, New Object() {e})
     End Sub
 
+    ''' <summary>How many handlers the watcher's event (Created, Changed, Renamed) hands on to.</summary>
+    Private Shared Function Handlers(ByVal fsw As FileSystemWatcher, ByVal strEvent As String) As Integer
+        For Each fld As FieldInfo In GetType(FileSystemWatcher).GetFields(BindingFlags.NonPublic Or BindingFlags.Instance)
+            If GetType([Delegate]).IsAssignableFrom(fld.FieldType) AndAlso fld.Name.IndexOf(strEvent, StringComparison.OrdinalIgnoreCase) >= 0 Then
+                Dim dlg As [Delegate] = CType(fld.GetValue(fsw), [Delegate])
+                Return If(dlg Is Nothing, 0, dlg.GetInvocationList().Length)
+            End If
+        Next
+        Throw New MissingFieldException("FileSystemWatcher", strEvent)
+    End Function
+
     ''' <summary>Lets the form's events and timer run until the condition holds or the time is up.</summary>
     Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal intSeconds As Integer = 20) As Boolean
         Dim dteEnd As Date = Now.AddSeconds(intSeconds)
@@ -308,6 +319,10 @@ Public Class WatchAndDropTests
             GetType(FileSystemWatcher).GetMethod("OnRenamed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
                 .Invoke(sec.fswWatcherD, {New RenamedEventArgs(WatcherChangeTypes.Renamed, strDecrypt, "raised.txt.cry", "raised.tmp")})
             Assert.True(WaitFor(Function() File.Exists(Path.Combine(strDecrypt, "raised.txt"))))
+            ' Watching was started three times, and each event still reaches its handler once.
+            Assert.Equal(1, Handlers(sec.fswWatcher, "Created"))
+            Assert.Equal(1, Handlers(sec.fswWatcherD, "Created"))
+            Assert.Equal(1, Handlers(sec.fswWatcherD, "Renamed"))
             sec.chkTimerWatch.Checked = False
             sec.chkPwdKey.Checked = False
             sec.btnDecryptFolderClear.PerformClick()
