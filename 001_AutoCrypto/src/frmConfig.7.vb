@@ -833,16 +833,19 @@ Partial Public Class frmConfig
                             If IsExceptionModuleTerminated(strFilePath, True) Then
                                 ' A file recorded as locked is encrypted without the update check.
                                 ' Its locked entry is cleared only when encryption succeeds, so
-                                ' failures are retried on the next pass.
+                                ' failures are retried on the next pass, and the plain file is
+                                ' removed only when no encryption it needed failed.
+                                Dim blnEncrypted As Boolean = True
                                 If GetSetting("AutoCrypto", c_LockedFilesSubKey, strFilePath, "") <> "" Then
-                                    If EncryptPlaneFile(strFilePath) Then
+                                    blnEncrypted = EncryptPlaneFile(strFilePath)
+                                    If blnEncrypted Then
                                         DeleteSetting("AutoCrypto", c_LockedFilesSubKey, strFilePath)
                                     End If
                                 ElseIf IsUpdatedPlaneFile(strFilePath, 1) Then
-                                    EncryptPlaneFile(strFilePath)
+                                    blnEncrypted = EncryptPlaneFile(strFilePath)
                                 End If
 
-                                DeletePlaneFile(strFilePath, True)
+                                If blnEncrypted Then DeletePlaneFile(strFilePath, True)
                             End If
                         Else
                             DeleteSetting("AutoCrypto", c_EncryptQueueSubKey, strFilePath)

@@ -496,14 +496,14 @@ Partial Public Class frmConfig
                 SetAttr(strFilePath, FileAttribute.Normal)
             End If
 
-            Dim strEncryptedFilePath As String = GetTransposeQueueNameByValue(strFilePath)
+            Dim strEncryptedFilePath As String = GetFilePathTranspose(strFilePath)
             If strEncryptedFilePath <> "" Then
                 ' If the encrypted original is gone, the plain file is encrypted again under its
-                ' own name plus .cry before being removed.
+                ' own name plus .cry before being removed; when that fails, it is kept.
                 If File.Exists(strEncryptedFilePath) = False Then
                     MsgBox("元のファイル " & Path.GetFileName(strEncryptedFilePath) & " が削除されています。" & vbCrLf & _
                            Path.GetFileName(strFilePath) & ".cry という名前で暗号化します。")
-                    EncryptPlaneFile(strFilePath)
+                    If EncryptPlaneFile(strFilePath) = False Then Return False
                 End If
             End If
 

@@ -132,6 +132,36 @@ Public Class CommandLineTests
         Assert.Equal("plain note" & vbLf & "edited" & vbLf, File.ReadAllText(strPlain))
     End Sub
 
+    ''' <summary>
+    ''' When the opened copy's encrypted original is gone and the copy cannot be encrypted again,
+    ''' here for want of its key, the copy is kept.
+    ''' </summary>
+    <Fact>
+    Public Sub OpenKeepsThePlainCopyWhoseOriginalIsGoneAndCannotBeEncryptedAgain()
+        Dim strFolder As String = NewWorkFolder()
+        Dim strPlain As String = Path.Combine(strFolder, "kept.txt")
+        Dim strKey As String = Path.Combine(KeyRing, Environment.UserName & ".dat")
+        File.WriteAllText(strPlain, "kept note")
+        Assert.True(Encrypt(strPlain))
+        Associate(strFolder, "text/plain", "sleep 1; rm -f ""$1.cry""; mv """ & strKey & """ """ & strKey & ".away""")
+
+        Try
+            Using d As Dialogs = StartDialogs().Password("ユーザー認証", "password").Answer("が削除されています", "OK").Answer("が鍵ホルダにありません", "OK")
+                Dim sec As frmConfig = Start(1)
+                sec.strFilePathForDecryptOpen = strPlain & ".cry"
+                sec.DecryptOpen(strPlain & ".cry")
+                Pump(2000)
+                sec.Dispose()
+                Assert.Equal(1, d.Texts("が削除されています"))
+                Assert.Empty(d.Unexpected)
+            End Using
+        Finally
+            File.Move(strKey & ".away", strKey)
+        End Try
+        Assert.Equal("kept note", File.ReadAllText(strPlain))
+        File.Delete(strPlain)
+    End Sub
+
     ''' <summary>Makes a small program of the test's the one xdg-mime associates with the type.</summary>
     Public Shared Function Associate(ByVal strFolder As String, ByVal strMime As String, ByVal strScript As String) As String
         Dim strProgram As String = Path.Combine(strFolder, "actest-open")

@@ -270,6 +270,36 @@ Public Class WatchAndDropTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A queued file whose encryption fails on a timer pass, here for want of its key, stays as it
+    ''' is, and a later pass encrypts it.
+    ''' </summary>
+    <Fact>
+    Public Sub AQueuedFileThatCannotBeEncryptedYetIsKeptForTheNextPass()
+        Dim strPlain As String = Path.Combine(WatchFolder, "keyless-" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim strKey As String = Path.Combine(KeyRing, Environment.UserName & ".dat")
+
+        Using d As Dialogs = StartDialogs().Answer("が鍵ホルダにありません", "OK")
+            Dim sec As frmConfig = Start(0)
+            Try
+                Using fs As New FileStream(strPlain, FileMode.Create, FileAccess.Write, FileShare.None)
+                    fs.Write(New Byte() {65, 66, 67}, 0, 3)
+                    fs.Flush()
+                    Pump(3000)
+                    File.Move(strKey, strKey & ".away")
+                End Using
+                Assert.True(WaitFor(Function() d.Texts("が鍵ホルダにありません") > 0, 30))
+                Pump(3000)
+                Assert.True(File.Exists(strPlain))
+            Finally
+                File.Move(strKey & ".away", strKey)
+            End Try
+            Assert.True(WaitFor(Function() File.Exists(strPlain & ".cry") AndAlso Not File.Exists(strPlain), 30))
+            Quit(sec, d)
+            Assert.Empty(d.Unexpected)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CryFilesSavedRenamedOrTimedIntoTheDecryptFolderAreDecrypted()
         Dim strWork As String = NewWorkFolder()
