@@ -28,8 +28,8 @@ Public Class Form1
 
     End Sub
     ''' <summary>
-    ''' Returns False when the dialog is cancelled. A caught exception also ends with the default
-    ''' False.
+    ''' Returns False when the dialog is cancelled. A caught exception shows that the shortcut was
+    ''' not made and also ends with the default False.
     ''' </summary>
     Private Function MakeShortcut() As Boolean
         ' CreateObject returns Object, so the calls on the shortcut are late-bound and need Option
@@ -70,6 +70,7 @@ Public Class Form1
 
 
         Catch ex As Exception
+            MsgBox("ショートカットを作成できませんでした。")
         End Try
 
     End Function
@@ -82,7 +83,12 @@ Public Class Form1
         i = CountProcessModule(c_AppName)
         If i = 0 Then
             If MsgBox("AutoCryptoを起動します。", MsgBoxStyle.OKCancel, c_AppName) = MsgBoxResult.Ok Then
-                Shell(c_AppName, AppWinStyle.NormalNoFocus)
+                ' Shell throws when AutoCrypto is not beside this program; the form still closes.
+                Try
+                    Shell(c_AppName, AppWinStyle.NormalNoFocus)
+                Catch ex As Exception
+                    MsgBox("AutoCryptoを起動できませんでした。" & vbCrLf & ex.Message, MsgBoxStyle.Critical, c_AppName)
+                End Try
             End If
         End If
         Me.Close()

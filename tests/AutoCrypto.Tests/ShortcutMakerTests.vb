@@ -44,6 +44,20 @@ Public Class ShortcutMakerTests
     End Sub
 
     <Fact>
+    Public Sub CloseWithoutAutoCryptoBesideItSaysSoAndCloses()
+        ChDir(NewWorkFolder())
+        Using d As New Dialogs(), frm As New Form1()
+            d.Answer("AutoCryptoを起動します。", "OK").Answer("起動できませんでした", "OK")
+            frm.Show()
+            frm.btnClose.PerformClick()
+            Assert.False(frm.Visible)
+            Assert.Equal(1, d.Texts("AutoCryptoを起動できませんでした。"))
+            Assert.Empty(d.Unexpected)
+        End Using
+        ChDir(strBinFolder)
+    End Sub
+
+    <Fact>
     Public Sub CloseStartsAutoCryptoWhenItIsNotRunning()
         ChDir(strBinFolder)
         Using d As New Dialogs(), frm As New Form1()
