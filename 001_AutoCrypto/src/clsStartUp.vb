@@ -50,11 +50,13 @@ Public Class clsStartUp
 
 
                     If CmdLineArgs(1) = c_CommandLineArgsOpen Then
+                        ' A missing file gives mode 9, which processes nothing.
                         If Not System.IO.File.Exists(CmdLineArgs(2)) Then
                             Mode = 9
+                        Else
+                            'Commandlineからアプリが起動 /O file.pdf
+                            Mode = 1
                         End If
-                        'Commandlineからアプリが起動 /O file.pdf
-                        Mode = 1
                         ' FilePath is set only for modes 1 to 3; Mode 4 takes its paths from
                         ' CmdLineArgs.
                         FilePath = CmdLineArgs(2)
@@ -62,17 +64,19 @@ Public Class clsStartUp
                     ElseIf CmdLineArgs(1) = c_CommandLineArgsDecrypt Then
                         If Not System.IO.File.Exists(CmdLineArgs(2)) Then
                             Mode = 9
+                        Else
+                            'Commandlineからアプリが起動 /D file.pdf
+                            Mode = 2
                         End If
-                        'Commandlineからアプリが起動 /D file.pdf
-                        Mode = 2
                         FilePath = CmdLineArgs(2)
 
                     ElseIf CmdLineArgs(1) = c_CommandLineArgsEncrypt Then
                         If Not System.IO.File.Exists(CmdLineArgs(2)) Then
                             Mode = 9
+                        Else
+                            'Commandlineからアプリが起動 /E file.pdf
+                            Mode = 3
                         End If
-                        'Commandlineからアプリが起動 /E file.pdf
-                        Mode = 3
                         FilePath = CmdLineArgs(2)
                     Else
                         If Not System.IO.File.Exists(CmdLineArgs(1)) Then
@@ -105,7 +109,14 @@ Public Class clsStartUp
             ' Cuts at the last separator, e.g. "C:\Tools\AutoCrypto.exe" becomes "C:\Tools".
             sec.strCurrentDirectory = Mid(sec.strCurrentDirectory, 1, InStrRev(sec.strCurrentDirectory, System.IO.Path.DirectorySeparatorChar) - 1)
             ' From here relative paths resolve against the executable's folder, while the
-            ' File.Exists checks above used the caller's folder.
+            ' File.Exists checks above used the caller's folder, so the file paths are made full
+            ' against the caller's folder first.
+            If FilePath <> "" Then FilePath = System.IO.Path.GetFullPath(FilePath)
+            If Mode = 4 Then
+                For arg = 1 To CmdLineArgs.GetUpperBound(0)
+                    CmdLineArgs(arg) = System.IO.Path.GetFullPath(CmdLineArgs(arg))
+                Next
+            End If
             ChDir(sec.strCurrentDirectory)   'カレントディレクトリの変更
 
             ' A failed check narrows the available functions but does not stop start-up.
