@@ -257,6 +257,8 @@ Partial Public Class frmConfig
             ' This is a busy loop on the calling thread with no message pumping, so a form calling
             ' it stays unresponsive for the whole wait.
             Do Until DateAndTime.Timer - sngStartTime > intWaitSecond
+                ' Timer starts again from 0 at midnight, so the start moves back by a day.
+                If DateAndTime.Timer < sngStartTime - 1 Then sngStartTime -= 86400
                 intDummy = intDummy + intDummy
             Loop
             Return True

@@ -429,6 +429,8 @@ Partial Public Class frmConfig
             ' a whole second. For example, 50,000,000 bytes gives about 5 seconds. Timer counts
             ' seconds since midnight.
             While DateAndTime.Timer - lngStartTime <= intFileSize / 10000000
+                ' Timer starts again from 0 at midnight, so the start moves back by a day.
+                If DateAndTime.Timer < lngStartTime - 1 Then lngStartTime -= 86400
                 lngHoldTime += lngHoldTime
             End While
         Catch exNcl As Exception

@@ -344,15 +344,16 @@ Partial Public Class frmConfig
 
     ''' <summary>
     ''' Loops until the file opens for writing with FileShare.None, which succeeds only when no
-    ''' other handle is open on it. Failures retry every 300 ms with no timeout, so a file held open
-    ''' elsewhere blocks the calling thread. FileMode.Append creates the file when it is absent.
+    ''' other handle is open on it. A file held open elsewhere retries every 300 ms with no timeout,
+    ''' blocking the calling thread; a failure that waiting cannot end, such as a denied access or a
+    ''' missing folder, is thrown to the caller. FileMode.Append creates the file when it is absent.
     ''' </summary>
     Private Sub WaitForExclusiveAccess(fullPath As String)
         While True
             Try
                 Dim stream As New FileStream(fullPath, FileMode.Append, FileAccess.Write, FileShare.None)
                 stream.Close()
-            Catch exc As Exception
+            Catch exc As IOException When Not TypeOf exc Is DirectoryNotFoundException
                 Thread.Sleep(300)
                 Continue While
             End Try
@@ -388,6 +389,8 @@ Partial Public Class frmConfig
                 Dim intSaveTimer As Integer
                 intSaveTimer = CInt(DateAndTime.Timer)
                 While DateAndTime.Timer - intSaveTimer <= 5
+                    ' Timer starts again from 0 at midnight, so the start moves back by a day.
+                    If DateAndTime.Timer < intSaveTimer - 1 Then intSaveTimer -= 86400
                     intWaitCount = intWaitCount + intWaitCount
                 End While
             End If
