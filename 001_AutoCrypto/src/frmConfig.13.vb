@@ -574,6 +574,7 @@ Partial Public Class frmConfig
 		Try
 			' 復号に認証要求
 			blnDecryptAutho = chkDecryptAutho.Checked
+			blnConfigChanged = True
 			If blnDecryptAutho = False Then
 				If MsgBox("安全のために「復号化する時は認証する」設定を" & _
 				 "強くおすすめします。" & vbCrLf & _

@@ -566,7 +566,9 @@ Partial Public Class frmConfig
                 Else
                     blnAutho = False
                 End If
-                If blnReWrite Then
+                ' A reset by CountAuthoErr has deleted the settings and closed the form, and nothing
+                ' is saved over it.
+                If blnReWrite And Not IsDisposed Then
                     SaveConfigALL()
                 End If
                 Return blnAutho
