@@ -371,6 +371,7 @@ Partial Public Class frmConfig
 				End With
 			End If
 		Catch ex As System.Exception
+			If Not SubKey Is Nothing Then SubKey.Close()
 			MsgBox(ex.Message, MsgBoxStyle.Critical, "ファイルサブキー値削除エラー")
 		End Try
 	End Sub
@@ -412,6 +413,7 @@ Partial Public Class frmConfig
 					' GetValue returns Nothing for a missing value, so callers can get Nothing
 					' here instead of "" when the key exists.
 					SubKeyValue = .GetValue(SubKeyName)
+					.Close()
 				End With
 			Else
 				' A missing key is created and filled with defaults, so the first read on a new
@@ -432,16 +434,18 @@ Partial Public Class frmConfig
 		Dim strSubKey As String
 		Dim strSubKeyNames() As String
 		Try
-			SubKey = OpenSubKey(strFilesSubKey, False)
+			' The files subkey is looked for by its last name among the child keys of its parent.
+			SubKey = OpenSubKey(Mid(strFilesSubKey, 1, InStrRev(strFilesSubKey, "\") - 1), False)
 			If Not SubKey Is Nothing Then
 				With SubKey
 					strSubKeyNames = .GetSubKeyNames
 					For Each strSubKey In strSubKeyNames
-						If strSubKey = strFilesSubKey Then
+						If strSubKey = Mid(strFilesSubKey, InStrRev(strFilesSubKey, "\") + 1) Then
 							blnExist = True
 							Exit For
 						End If
 					Next
+					.Close()
 				End With
 				Return blnExist
 			Else
@@ -460,6 +464,7 @@ Partial Public Class frmConfig
 			If Not SubKey Is Nothing Then
 				With SubKey
 					SubKeyValue = .GetValue(SubKeyName)
+					.Close()
 				End With
 			Else
 				CreateFilesSubKey(strFilesSubKey)
