@@ -100,19 +100,19 @@ Public Class clsRSAKey
     End Sub
 
     ''' <summary>
-    ''' The container name only selects the provider; the returned public key comes from the XML
-    ''' passed in, after FromXmlString replaces the provider's key.
+    ''' The returned public key comes from the XML passed in, loaded into a provider bound to no
+    ''' container: FromXmlString on a provider opened with the container name would replace the key
+    ''' pair stored under that name.
     ''' </summary>
     Public Shared Function GetRSAPublicKey(ByVal ContainerName As String, ByVal strXMLKeyInfo As String) As String
 
-        Dim cspParams As New CspParameters()
         Try
-            cspParams.KeyContainerName = ContainerName
-            Dim rsaKey As New RSACryptoServiceProvider(cspParams)
+            Using rsaKey As New RSACryptoServiceProvider()
 
-            rsaKey.FromXmlString(strXMLKeyInfo)
-            MsgBox(rsaKey.ToXmlString(False))
-            Return rsaKey.ToXmlString(False)
+                rsaKey.FromXmlString(strXMLKeyInfo)
+                MsgBox(rsaKey.ToXmlString(False))
+                Return rsaKey.ToXmlString(False)
+            End Using
 
         Catch e As Exception
             MsgBox(e.Message, MsgBoxStyle.Critical)
