@@ -89,7 +89,7 @@ Partial Public Class frmConfig
     ''' </summary>
     Private Function GetPubKeyFromFile(ByVal strPubKeyPath As String) As String
         ' Holds indexes 0 to 20, so a file can have at most 21 lines; a longer file throws and the
-        ' catch only shows the message.
+        ' catch closes the file and shows the message.
         Dim strPubKeyPartTmp(20) As String  '暗号化されたバイト配列の文字列変換時の改行単位分割数(1500文字×n)
         Dim FileNo As Integer
         Dim i As Integer
@@ -120,6 +120,7 @@ Partial Public Class frmConfig
                 Return ""
             End If
         Catch ex As Exception
+            If FileNo > 0 Then FileClose(FileNo)
             MsgBox(ex.Message, MsgBoxStyle.Critical, "ファイル公開鍵取得エラー")
         End Try
     End Function

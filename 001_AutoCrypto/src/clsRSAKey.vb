@@ -21,10 +21,12 @@ Public Class clsRSAKey
             MsgBox(ContainerName & "コンテナを作成")
 
             'Create a new RSA key and save it in the container.
-            Dim rsaKey As New RSACryptoServiceProvider(cspParams)
+            ' Disposing keeps the stored pair: the provider persists a named container's key.
+            Using rsaKey As New RSACryptoServiceProvider(cspParams)
 
-            ' True includes the private parameters in the XML.
-            GenKey_SaveInContainer = rsaKey.ToXmlString(True)
+                ' True includes the private parameters in the XML.
+                GenKey_SaveInContainer = rsaKey.ToXmlString(True)
+            End Using
 
         Catch e As Exception
             MsgBox(e.Message, MsgBoxStyle.Critical, "公開鍵コンテナ情報生成保存エラー")
@@ -39,9 +41,10 @@ Public Class clsRSAKey
             cspParams.KeyContainerName = ContainerName
 
             'Create a new RSA key and save it in the container.
-            Dim rsaKey As New RSACryptoServiceProvider(cspParams) 
+            Using rsaKey As New RSACryptoServiceProvider(cspParams)
 
-            GetKeyFromContainer = rsaKey.ToXmlString(True)
+                GetKeyFromContainer = rsaKey.ToXmlString(True)
+            End Using
 
 
         Catch e As Exception
@@ -61,10 +64,11 @@ Public Class clsRSAKey
             cspParams.KeyContainerName = ContainerName
 
             'Create a new RSA key and save it in the container.
-            Dim rsaKey As New RSACryptoServiceProvider(cspParams)
+            Using rsaKey As New RSACryptoServiceProvider(cspParams)
 
-            ' False exports only the modulus and exponent.
-            Return rsaKey.ToXmlString(False)
+                ' False exports only the modulus and exponent.
+                Return rsaKey.ToXmlString(False)
+            End Using
 
         Catch e As Exception
             Return ""
@@ -128,9 +132,10 @@ Public Class clsRSAKey
 
             csp.KeyContainerName = strContainerName
             MsgBox(strContainerName & "コンテナを作成")
-            Dim rsa As New RSACryptoServiceProvider(csp)
+            Using rsa As New RSACryptoServiceProvider(csp)
 
-            Return rsa.ToXmlString(True)
+                Return rsa.ToXmlString(True)
+            End Using
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "公開鍵生成エラー")

@@ -279,6 +279,7 @@ Partial Public Class frmConfig
                 ConfigLock()
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "設定ロックエラー")
         End Try
     End Sub
 

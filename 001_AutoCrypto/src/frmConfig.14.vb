@@ -543,6 +543,11 @@ Partial Public Class frmConfig
                             ' folder itself is compared with strKeyRing.
                             strBackupFolder = strBackupFolder & Path.DirectorySeparatorChar & c_KeyRingSubKey
                         End If
+                        ' A drive root or the key ring's parent gives the key ring itself here.
+                        If strBackupFolder = strKeyRing Then
+                            MsgBox("使用中の鍵ホルダをバックアップの保存先にすることはできません。")
+                            Exit Sub
+                        End If
 
 
                         If Not Directory.Exists(strBackupFolder) Then

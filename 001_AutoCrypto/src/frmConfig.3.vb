@@ -302,7 +302,7 @@ Partial Public Class frmConfig
     ''' <summary>
     ''' Returns 1 once a key holder is set, either the default or one the user registers, creating
     ''' the settings encryption key file if it is missing. Otherwise it returns 0, and an exception
-    ''' also returns the default 0.
+    ''' shows its message and also returns the default 0.
     ''' </summary>
     Private Function SetKeyRing(ByVal blnShowMsg As Boolean) As Integer
         Try
@@ -332,13 +332,13 @@ Partial Public Class frmConfig
 
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, vbOKOnly + vbCritical, "鍵ホルダ設定エラー")
         End Try
     End Function
     ''' <summary>
     ''' Returns the load status when an existing settings file is accepted, or the wizard's status
     ''' when none exists. It returns 0 when the user declines to load the file or no folder is set,
-    ''' and an exception returns the default 0.
+    ''' and an exception shows its message and returns the default 0.
     ''' </summary>
     Private Function SetConfigFolder(ByVal blnShowMsg As Boolean) As Integer
         Try
@@ -392,7 +392,7 @@ Partial Public Class frmConfig
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, vbOKOnly + vbCritical, "設定保存フォルダ設定エラー")
         End Try
     End Function
 
@@ -877,6 +877,7 @@ Partial Public Class frmConfig
             Return blnReturn
 
         Catch ex As Exception
+            If Not objPwfrm Is Nothing Then objPwfrm.Dispose()
             MsgBox(ex.Message, vbOKOnly + vbCritical, "設定ウィザードエラー")
         End Try
     End Function

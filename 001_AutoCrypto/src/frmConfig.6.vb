@@ -363,8 +363,8 @@ Partial Public Class frmConfig
     Private Function EncryptExecution(ByVal strFullPath As String, _
                                       ByVal blnHoldSource As Boolean, _
                                       ByVal blnUseKey As Boolean) As Boolean
+        Dim frmOrg As New frmSplash
         Try
-            Dim frmOrg As New frmSplash
             Dim strPlaneFileName As String
             Dim strTempFilePath As String
             Dim strRandomHead As String
@@ -424,6 +424,7 @@ Partial Public Class frmConfig
             Return EncryptExecution
 
         Catch ex As Exception
+            frmOrg.Dispose()
             Return False
         End Try
     End Function
@@ -778,11 +779,11 @@ Partial Public Class frmConfig
     Private Function DecryptExecution(ByVal strFullPath As String, _
                                       ByVal blnHoldSource As Boolean, _
                                       ByVal blnUseKey As Boolean) As Boolean
+        Dim frmOrg As frmSplash = Nothing
         Try
             Dim strFileName As String
             Dim strPlaneFileName As String
             Dim strTempFilePath As String
-            Dim frmOrg As frmSplash
             Dim strRandomHead As String
 
             strFileName = GetFileNameByFullPath(strFullPath)
@@ -827,6 +828,7 @@ Partial Public Class frmConfig
             frmOrg = Nothing
 
         Catch ex As Exception
+            If Not frmOrg Is Nothing Then frmOrg.Dispose()
             MsgBox(ex.Message, MsgBoxStyle.Critical, "復号化実行エラー")
             Return False
         End Try

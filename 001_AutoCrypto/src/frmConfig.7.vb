@@ -547,6 +547,7 @@ Partial Public Class frmConfig
             Return blnResult
 
         Catch ex As Exception
+            If Not frmSpl Is Nothing Then frmSpl.Dispose()
             MsgBox(ex.Message, vbCritical, "復号化再試行エラー")
         End Try
     End Function

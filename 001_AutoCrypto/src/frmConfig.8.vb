@@ -275,6 +275,7 @@ Partial Public Class frmConfig
                 MsgBox("ファイルの起動に失敗しました。")
             End If
         Catch exNcl As Exception
+            MsgBox(exNcl.Message, MsgBoxStyle.Critical, "ファイル起動エラー")
         End Try
     End Sub
 

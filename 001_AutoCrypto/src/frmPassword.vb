@@ -557,7 +557,8 @@ Public Class frmPassword
 								Handles cbxDecryptKey.SelectedValueChanged
 
 		' Choosing c_PasswordKey means decrypting with a password alone. The password box becomes
-		' mandatory, and the toggle is disabled and reset to its initial caption.
+		' mandatory, and the toggle is disabled and reset to its initial caption. Choosing a key
+		' disables the box again, so the toggle's caption goes back to offering password entry.
 		If cbxDecryptKey.Text = c_PasswordKey Then
 			tbxPasswordCheck.Enabled = True
 			tbxPasswordCheck.Focus()
@@ -566,6 +567,7 @@ Public Class frmPassword
 		Else
 			tbxPasswordCheck.Enabled = False
 			btnInputPswd.Enabled = True
+			btnInputPswd.Text = c_InputPwdText
 		End If
 
 	End Sub
@@ -575,7 +577,7 @@ Public Class frmPassword
 		Dim strItem As String
 		For Each strItem In objComboBox.Items
 			If strItem = strValue Then
-				Return objComboBox.SelectedIndex
+				Return objComboBox.Items.IndexOf(strItem)
 			End If
 		Next
 
