@@ -152,15 +152,7 @@ Public Class KeysTests
 
     <Fact>
     Public Sub KeyExportedForSomeoneElsesPublicKeyIsNotImported()
-        Dim strFolder As String = NewWorkFolder()
-        Dim strExported As String = Path.Combine(strFolder, "theirs.dat")
-        Dim crp As New clsCrypto("Rijndael")
-        Assert.True(crp.CreateSaltIVFile(Path.Combine(strFolder, "plain.dat")))
-        crp.SaltIVFile = Path.Combine(strFolder, "plain.dat")
-        crp.Password = "abcd1234"
-        Using rsa As New RSACryptoServiceProvider()
-            crp.ExportEncSaltIVFileWithPswd(strExported, rsa.ToXmlString(False))
-        End Using
+        Dim strExported As String = ExportedForSomeoneElse(NewWorkFolder(), "theirs.dat")
         Dim sec As frmConfig = StartUnlocked()
         Using d As Dialogs = ImportDialogs(strExported).Answer("パスワードを取得できません", "OK") _
                 .Password("AutoCrypto_鍵インポート", "abcd1234").Answer("鍵のインポートに失敗しました", "OK")
@@ -186,12 +178,7 @@ Public Class KeysTests
         Assert.True(crp.CreateSaltIVFile(strInRing))
         Assert.True(crp.CreateSaltIVFile(strUnregistered))
         Dim bytUnregistered() As Byte = File.ReadAllBytes(strUnregistered)
-        Assert.True(crp.CreateSaltIVFile(Path.Combine(strFolder, "plain.dat")))
-        crp.SaltIVFile = Path.Combine(strFolder, "plain.dat")
-        crp.Password = "abcd1234"
-        Using rsa As New RSACryptoServiceProvider()
-            crp.ExportEncSaltIVFileWithPswd(Path.Combine(strFolder, "strayed.dat"), rsa.ToXmlString(False))
-        End Using
+        ExportedForSomeoneElse(strFolder, "strayed.dat")
         ' The copy into the key ring fails: its target is a link to a folder that does not exist.
         Assert.True(crp.CreateSaltIVFile(Path.Combine(strFolder, "clash.dat")))
         Process.Start("ln", "-s /nonexistent/clash.dat """ & Path.Combine(KeyRing, "clash.dat") & """").WaitForExit()
@@ -373,6 +360,18 @@ Public Class KeysTests
             Assert.Empty(d.Unexpected)
         End Using
     End Sub
+
+    ''' <summary>A new key with the password abcd1234, exported into strFolder for someone else's public key.</summary>
+    Private Shared Function ExportedForSomeoneElse(ByVal strFolder As String, ByVal strName As String) As String
+        Dim crp As New clsCrypto("Rijndael")
+        Assert.True(crp.CreateSaltIVFile(Path.Combine(strFolder, "plain.dat")))
+        crp.SaltIVFile = Path.Combine(strFolder, "plain.dat")
+        crp.Password = "abcd1234"
+        Using rsa As New RSACryptoServiceProvider()
+            crp.ExportEncSaltIVFileWithPswd(Path.Combine(strFolder, strName), rsa.ToXmlString(False))
+        End Using
+        Return Path.Combine(strFolder, strName)
+    End Function
 
     ''' <summary>Answers 鍵をインポートしますか with Yes, picks the file and stops after one import.</summary>
     Private Shared Function ImportDialogs(ByVal strPath As String) As Dialogs

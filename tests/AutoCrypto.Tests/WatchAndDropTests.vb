@@ -250,33 +250,12 @@ Public Class WatchAndDropTests
 
     ''' <summary>
     ''' A file still held open when it lands in the watch folder cannot be encrypted then; it is
-    ''' queued, and the timer encrypts it once it is closed.
+    ''' queued, and the timer encrypts it once it is closed. A timer pass that cannot encrypt it,
+    ''' here for want of its key, keeps it for a later pass.
     ''' </summary>
     <Fact>
     Public Sub TheTimerEncryptsAWatchedFileOnceItIsClosed()
         Dim strPlain As String = Path.Combine(WatchFolder, "held-" & Guid.NewGuid().ToString("N") & ".txt")
-
-        Using d As Dialogs = StartDialogs()
-            Dim sec As frmConfig = Start(0)
-            Using fs As New FileStream(strPlain, FileMode.Create, FileAccess.Write, FileShare.None)
-                fs.Write(New Byte() {65, 66, 67}, 0, 3)
-                fs.Flush()
-                Pump(3000)
-                Assert.False(File.Exists(strPlain & ".cry"))
-            End Using
-            Assert.True(WaitFor(Function() File.Exists(strPlain & ".cry") AndAlso Not File.Exists(strPlain), 30))
-            Quit(sec, d)
-            Assert.Empty(d.Unexpected)
-        End Using
-    End Sub
-
-    ''' <summary>
-    ''' A queued file whose encryption fails on a timer pass, here for want of its key, stays as it
-    ''' is, and a later pass encrypts it.
-    ''' </summary>
-    <Fact>
-    Public Sub AQueuedFileThatCannotBeEncryptedYetIsKeptForTheNextPass()
-        Dim strPlain As String = Path.Combine(WatchFolder, "keyless-" & Guid.NewGuid().ToString("N") & ".txt")
         Dim strKey As String = Path.Combine(KeyRing, Environment.UserName & ".dat")
 
         Using d As Dialogs = StartDialogs().Answer("が鍵ホルダにありません", "OK")
@@ -286,6 +265,7 @@ Public Class WatchAndDropTests
                     fs.Write(New Byte() {65, 66, 67}, 0, 3)
                     fs.Flush()
                     Pump(3000)
+                    Assert.False(File.Exists(strPlain & ".cry"))
                     File.Move(strKey, strKey & ".away")
                 End Using
                 Assert.True(WaitFor(Function() d.Texts("が鍵ホルダにありません") > 0, 30))
