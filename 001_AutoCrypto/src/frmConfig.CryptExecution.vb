@@ -48,7 +48,7 @@ Partial Public Class frmConfig
             End If
             ' Mod 32 keeps only the ReadOnly (1), Hidden (2), System (4), Volume (8) and Directory
             ' (16) bits. An archived read-only file is 32 + 1 = 33, which becomes 1.
-            intAttribute = intAttribute Mod c_ConfigCountItems
+            intAttribute = intAttribute Mod 32
 
             ' Branches run from the highest bit down, so a directory is reported as such whatever
             ' other low bits are set, and any value from 4 to 15 is reported as a system file.

@@ -1,8 +1,6 @@
 Option Strict Off
 Option Explicit On
 Imports System.IO
-Imports AutoCrypto.FileUtility
-Imports AutoCrypto.Constant
 Partial Public Class frmConfig
     Inherits System.Windows.Forms.Form
 
@@ -168,7 +166,7 @@ Partial Public Class frmConfig
         Me.tbcConfig.Controls.Add(Me.tbpCryptoRule)
         Me.tbcConfig.Controls.Add(Me.tbpKey)
         Me.tbcConfig.Controls.Add(Me.tbpUser)
-        Me.tbcConfig.Location = New System.Drawing.Point(8, c_ConfigCountItems)
+        Me.tbcConfig.Location = New System.Drawing.Point(8, 32)
         Me.tbcConfig.Name = "tbcConfig"
         Me.tbcConfig.SelectedIndex = 0
         Me.tbcConfig.Size = New System.Drawing.Size(336, 392)
@@ -227,7 +225,7 @@ Partial Public Class frmConfig
         Me.Label10.Name = "Label10"
         Me.Label10.Size = New System.Drawing.Size(296, 16)
         Me.Label10.TabIndex = 80
-        Me.Label10.Text = c_DefaultWatchFolder
+        Me.Label10.Text = "暗号化"
         Me.Label10.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
         'tbxDecryptFolder
@@ -320,7 +318,7 @@ Partial Public Class frmConfig
         Me.chkPwdKey.ImeMode = System.Windows.Forms.ImeMode.NoControl
         Me.chkPwdKey.Location = New System.Drawing.Point(216, 24)
         Me.chkPwdKey.Name = "chkPwdKey"
-        Me.chkPwdKey.Size = New System.Drawing.Size(104, c_ConfigCountItems)
+        Me.chkPwdKey.Size = New System.Drawing.Size(104, 32)
         Me.chkPwdKey.TabIndex = 2
         Me.chkPwdKey.Text = "パスワードだけで暗号化/復号化"
         '
@@ -415,7 +413,7 @@ Partial Public Class frmConfig
         'cbxTempUseKey
         '
         Me.cbxTempUseKey.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cbxTempUseKey.Location = New System.Drawing.Point(72, c_ConfigCountItems)
+        Me.cbxTempUseKey.Location = New System.Drawing.Point(72, 32)
         Me.cbxTempUseKey.Name = "cbxTempUseKey"
         Me.cbxTempUseKey.Size = New System.Drawing.Size(120, 20)
         Me.cbxTempUseKey.TabIndex = 1
@@ -424,7 +422,7 @@ Partial Public Class frmConfig
         '
         Me.lblUseKey.Font = New System.Drawing.Font("MS UI Gothic", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
         Me.lblUseKey.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(192, Byte), Integer))
-        Me.lblUseKey.Location = New System.Drawing.Point(8, c_ConfigCountItems)
+        Me.lblUseKey.Location = New System.Drawing.Point(8, 32)
         Me.lblUseKey.Name = "lblUseKey"
         Me.lblUseKey.Size = New System.Drawing.Size(64, 16)
         Me.lblUseKey.TabIndex = 0
@@ -489,7 +487,7 @@ Partial Public Class frmConfig
         Me.chkHoldSourcePswdDec.AccessibleName = ""
         Me.chkHoldSourcePswdDec.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(192, Byte), Integer))
         Me.chkHoldSourcePswdDec.ImeMode = System.Windows.Forms.ImeMode.NoControl
-        Me.chkHoldSourcePswdDec.Location = New System.Drawing.Point(c_ConfigCountItems, 64)
+        Me.chkHoldSourcePswdDec.Location = New System.Drawing.Point(32, 64)
         Me.chkHoldSourcePswdDec.Name = "chkHoldSourcePswdDec"
         Me.chkHoldSourcePswdDec.Size = New System.Drawing.Size(272, 16)
         Me.chkHoldSourcePswdDec.TabIndex = 36
@@ -513,7 +511,7 @@ Partial Public Class frmConfig
         Me.chkHoldSourceTempKeyDec.AccessibleName = ""
         Me.chkHoldSourceTempKeyDec.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(192, Byte), Integer))
         Me.chkHoldSourceTempKeyDec.ImeMode = System.Windows.Forms.ImeMode.NoControl
-        Me.chkHoldSourceTempKeyDec.Location = New System.Drawing.Point(c_ConfigCountItems, 40)
+        Me.chkHoldSourceTempKeyDec.Location = New System.Drawing.Point(32, 40)
         Me.chkHoldSourceTempKeyDec.Name = "chkHoldSourceTempKeyDec"
         Me.chkHoldSourceTempKeyDec.Size = New System.Drawing.Size(272, 16)
         Me.chkHoldSourceTempKeyDec.TabIndex = 35
@@ -589,7 +587,7 @@ Partial Public Class frmConfig
         Me.lblCountAuthoErr.ForeColor = System.Drawing.Color.Red
         Me.lblCountAuthoErr.Location = New System.Drawing.Point(272, 40)
         Me.lblCountAuthoErr.Name = "lblCountAuthoErr"
-        Me.lblCountAuthoErr.Size = New System.Drawing.Size(c_ConfigCountItems, 16)
+        Me.lblCountAuthoErr.Size = New System.Drawing.Size(32, 16)
         Me.lblCountAuthoErr.TabIndex = 9
         Me.lblCountAuthoErr.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         Me.lblCountAuthoErr.Visible = False
@@ -763,7 +761,7 @@ Partial Public Class frmConfig
         'cbxDefaultKey
         '
         Me.cbxDefaultKey.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cbxDefaultKey.Location = New System.Drawing.Point(104, c_ConfigCountItems)
+        Me.cbxDefaultKey.Location = New System.Drawing.Point(104, 32)
         Me.cbxDefaultKey.Name = "cbxDefaultKey"
         Me.cbxDefaultKey.Size = New System.Drawing.Size(120, 20)
         Me.cbxDefaultKey.TabIndex = 14
@@ -771,7 +769,7 @@ Partial Public Class frmConfig
         'lblDefaultKeyFile
         '
         Me.lblDefaultKeyFile.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(192, Byte), Integer))
-        Me.lblDefaultKeyFile.Location = New System.Drawing.Point(16, c_ConfigCountItems)
+        Me.lblDefaultKeyFile.Location = New System.Drawing.Point(16, 32)
         Me.lblDefaultKeyFile.Name = "lblDefaultKeyFile"
         Me.lblDefaultKeyFile.Size = New System.Drawing.Size(88, 16)
         Me.lblDefaultKeyFile.TabIndex = 13
@@ -917,7 +915,7 @@ Partial Public Class frmConfig
         Me.chkRemakePubkey.ImeMode = System.Windows.Forms.ImeMode.NoControl
         Me.chkRemakePubkey.Location = New System.Drawing.Point(8, 48)
         Me.chkRemakePubkey.Name = "chkRemakePubkey"
-        Me.chkRemakePubkey.Size = New System.Drawing.Size(112, c_ConfigCountItems)
+        Me.chkRemakePubkey.Size = New System.Drawing.Size(112, 32)
         Me.chkRemakePubkey.TabIndex = 70
         Me.chkRemakePubkey.Text = "公開鍵を再作成"
         '
@@ -1075,7 +1073,7 @@ Partial Public Class frmConfig
         Me.tbxKeyFileName.AccessibleDescription = ""
         Me.tbxKeyFileName.AccessibleName = ""
         Me.tbxKeyFileName.Enabled = False
-        Me.tbxKeyFileName.Location = New System.Drawing.Point(184, c_ConfigCountItems)
+        Me.tbxKeyFileName.Location = New System.Drawing.Point(184, 32)
         Me.tbxKeyFileName.Name = "tbxKeyFileName"
         Me.tbxKeyFileName.Size = New System.Drawing.Size(136, 19)
         Me.tbxKeyFileName.TabIndex = 33
@@ -1087,10 +1085,10 @@ Partial Public Class frmConfig
         Me.lblKeyFileName.Enabled = False
         Me.lblKeyFileName.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(192, Byte), Integer))
         Me.lblKeyFileName.ImeMode = System.Windows.Forms.ImeMode.NoControl
-        Me.lblKeyFileName.Location = New System.Drawing.Point(128, c_ConfigCountItems)
+        Me.lblKeyFileName.Location = New System.Drawing.Point(128, 32)
         Me.lblKeyFileName.Name = "lblKeyFileName"
         Me.lblKeyFileName.Size = New System.Drawing.Size(56, 16)
-        Me.lblKeyFileName.TabIndex = c_ConfigCountItems
+        Me.lblKeyFileName.TabIndex = 32
         Me.lblKeyFileName.Text = "鍵の名前:"
         Me.lblKeyFileName.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
@@ -1118,7 +1116,7 @@ Partial Public Class frmConfig
         Me.chkAdvanced.ImeMode = System.Windows.Forms.ImeMode.NoControl
         Me.chkAdvanced.Location = New System.Drawing.Point(8, 24)
         Me.chkAdvanced.Name = "chkAdvanced"
-        Me.chkAdvanced.Size = New System.Drawing.Size(112, c_ConfigCountItems)
+        Me.chkAdvanced.Size = New System.Drawing.Size(112, 32)
         Me.chkAdvanced.TabIndex = 31
         Me.chkAdvanced.Text = "共通鍵を作成"
         '
@@ -1268,7 +1266,7 @@ Partial Public Class frmConfig
         Me.tbxDecAppUser.Location = New System.Drawing.Point(288, 16)
         Me.tbxDecAppUser.MaxLength = 8
         Me.tbxDecAppUser.Name = "tbxDecAppUser"
-        Me.tbxDecAppUser.Size = New System.Drawing.Size(c_ConfigCountItems, 12)
+        Me.tbxDecAppUser.Size = New System.Drawing.Size(32, 12)
         Me.tbxDecAppUser.TabIndex = 53
         Me.tbxDecAppUser.TabStop = False
         '
@@ -1282,7 +1280,7 @@ Partial Public Class frmConfig
         Me.tbxEncAppUser.Location = New System.Drawing.Point(256, 16)
         Me.tbxEncAppUser.MaxLength = 8
         Me.tbxEncAppUser.Name = "tbxEncAppUser"
-        Me.tbxEncAppUser.Size = New System.Drawing.Size(c_ConfigCountItems, 12)
+        Me.tbxEncAppUser.Size = New System.Drawing.Size(32, 12)
         Me.tbxEncAppUser.TabIndex = 52
         Me.tbxEncAppUser.TabStop = False
         '
@@ -1340,7 +1338,7 @@ Partial Public Class frmConfig
         Me.tbxAppUser.BackColor = System.Drawing.SystemColors.Control
         Me.tbxAppUser.BorderStyle = System.Windows.Forms.BorderStyle.None
         Me.tbxAppUser.Enabled = False
-        Me.tbxAppUser.Location = New System.Drawing.Point(120, c_ConfigCountItems)
+        Me.tbxAppUser.Location = New System.Drawing.Point(120, 32)
         Me.tbxAppUser.MaxLength = 8
         Me.tbxAppUser.Name = "tbxAppUser"
         Me.tbxAppUser.Size = New System.Drawing.Size(192, 12)
@@ -1353,7 +1351,7 @@ Partial Public Class frmConfig
         Me.lblAppUser.AccessibleName = "Password label"
         Me.lblAppUser.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(192, Byte), Integer))
         Me.lblAppUser.ImeMode = System.Windows.Forms.ImeMode.NoControl
-        Me.lblAppUser.Location = New System.Drawing.Point(8, c_ConfigCountItems)
+        Me.lblAppUser.Location = New System.Drawing.Point(8, 32)
         Me.lblAppUser.Name = "lblAppUser"
         Me.lblAppUser.Size = New System.Drawing.Size(104, 12)
         Me.lblAppUser.TabIndex = 51

@@ -141,9 +141,8 @@ Partial Public Class frmConfig
     Private Function GetFileRelatedExeName(ByVal strFileName As String) As String
         Dim stbExecutableName As New StringBuilder(1024)
         Try
-            ' FindExecutable returns a value above 32 on success and 32 or less as an error code,
-            ' so c_ConfigCountItems is the success threshold here.
-            If FindExecutable(strFileName, Nothing, stbExecutableName) > c_ConfigCountItems Then
+            ' FindExecutable returns a value above 32 on success and 32 or less as an error code.
+            If FindExecutable(strFileName, Nothing, stbExecutableName) > 32 Then
                 Dim strFileNameOnly As String = Path.GetFileNameWithoutExtension(stbExecutableName.ToString)
                 Return strFileNameOnly
             End If
@@ -206,7 +205,7 @@ Partial Public Class frmConfig
             End If
 
             Dim stbExecutableName As New StringBuilder(1024)
-            If FindExecutable(strPlaneFilePath, Nothing, stbExecutableName) > c_ConfigCountItems Then
+            If FindExecutable(strPlaneFilePath, Nothing, stbExecutableName) > 32 Then
                 Dim proInfo As New ProcessStartInfo
                 '起動プログラム
                 Dim strExeNameFull As String = stbExecutableName.ToString
@@ -358,7 +357,7 @@ Partial Public Class frmConfig
     Private Function GetSpecialProcessModule(ByVal strExtension As String) As String
         Try
             Dim stbExecutableName As New StringBuilder(1024)
-            If FindExecutable(strPlaneFilePath, Nothing, stbExecutableName) > c_ConfigCountItems Then
+            If FindExecutable(strPlaneFilePath, Nothing, stbExecutableName) > 32 Then
                 Dim strProcess As String = stbExecutableName.ToString
 
                 ' The extension is dropped because GetProcessesByName expects a name without .exe.

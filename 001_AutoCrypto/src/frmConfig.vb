@@ -170,11 +170,10 @@ Partial Public Class frmConfig
     Private strRijndaelSaltIVFile As String
     Private strConfigFile As String
     ''' <summary>
-    ''' Declared with upper bound 32, so the array has 33 slots, indexes 0 to 32. It is one more
-    ''' than a count of c_ConfigCountItems (32) would need. Keep the bound and that constant in step
-    ''' when settings are added.
+    ''' Declared with upper bound c_ConfigCountItems (32), so the array has 33 slots, indexes 0 to
+    ''' 32. It is one more than a count of c_ConfigCountItems would need.
     ''' </summary>
-    Private strConfigParam(32) As String
+    Private strConfigParam(c_ConfigCountItems) As String
     Private strProcessFilePath As String
     Private strProcessModule As String
     Private intCountProcessModule As Integer = 0
