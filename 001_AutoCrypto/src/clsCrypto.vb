@@ -77,8 +77,7 @@ Public Class clsCrypto
     ''' <summary>The key's password, decrypted with the private key in the container; "" on failure.</summary>
     Public Function ImportPasswordFromEncSaltIVFile(ByVal strPath As String, ByVal strContainerName As String, ByVal intBlockSize As Integer) As String
         Try
-            Dim bytBlock As Byte() = ReadExportBlock(strPath, 0, intBlockSize)
-            Return Encoding.UTF8.GetString(DecryptWithContainer(bytBlock, strContainerName))
+            Return Encoding.UTF8.GetString(DecryptWithContainer(ReadExportBlock(strPath, 0, intBlockSize), strContainerName))
         Catch ex As Exception
             Return ""
         End Try

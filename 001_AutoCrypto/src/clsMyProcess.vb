@@ -2,7 +2,7 @@ Public Class clsMyProcess
 
     Public Sub BindToRunningProcesses(ByVal strProcessName As String)
 
-        Dim myProcs() As Process = Process.GetProcessesByName(strProcessName)
+        Process.GetProcessesByName(strProcessName)
     End Sub
 
     ''' <summary>

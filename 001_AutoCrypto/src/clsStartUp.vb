@@ -19,11 +19,10 @@ Public Class clsStartUp
 
         Dim sec As frmConfig = New frmConfig
 
-        Dim str As String
-        Dim DLL_status As Integer
+        Dim strArg As String
+        Dim intPreparationStatus As Integer
         Dim arg As Integer
         Dim Mode As Integer = 0
-        Dim str_Mutex As String = "AutoCrypto"
         Dim NumberOfArguments As Integer
         Dim CmdLineArgs() As String
         Dim FilePath As String = ""
@@ -36,7 +35,7 @@ Public Class clsStartUp
             ' /D a.pdf" counts 3 and the switch sits at index 1.
             CmdLineArgs = Environment.GetCommandLineArgs()
 
-            For Each str In CmdLineArgs
+            For Each strArg In CmdLineArgs
                 NumberOfArguments = NumberOfArguments + 1
 
             Next
@@ -91,8 +90,8 @@ Public Class clsStartUp
                     ' before any setup.
                     If sec.IsSupportOS() = False Then
                         If MsgBox("お使いのパソコンでは、この動作でファイル名が変わる可能性があります。" & vbCrLf & _
-                                  "その場合は、" & str_Mutex & "を起動して画面にドラッグ＆ドロップして下さい。" & vbCrLf & vbCrLf & _
-                                  "続行しますか？", MsgBoxStyle.OkCancel, str_Mutex) <> MsgBoxResult.Ok Then
+                                  "その場合は、" & frmConfig.c_AppName & "を起動して画面にドラッグ＆ドロップして下さい。" & vbCrLf & vbCrLf & _
+                                  "続行しますか？", MsgBoxStyle.OkCancel, frmConfig.c_AppName) <> MsgBoxResult.Ok Then
                             Exit Sub
                         End If
                     End If
@@ -156,11 +155,11 @@ Public Class clsStartUp
 
 
             ' Status 1 ends the run, 2 continues; any other value falls through and does nothing.
-            DLL_status = sec.GetPreparationStatus() 'DLLの存在を確認できない場合は終了
-            If DLL_status = 1 Then
+            intPreparationStatus = sec.GetPreparationStatus() '設定や鍵の準備ができていない場合は終了
+            If intPreparationStatus = 1 Then
                 Exit Sub
-            ElseIf DLL_status = 2 Then
-                ' DLLの存在を確認できたら
+            ElseIf intPreparationStatus = 2 Then
+                ' 設定と鍵の準備ができていたら
                 blnIsHoldSourceDec = sec.blnHoldSourceDec
 
                 Dim intOpenStatus As Integer
@@ -182,7 +181,7 @@ Public Class clsStartUp
                                     End If
                                 ElseIf intOpenStatus = 2 Then
                                     MsgBox("ユーザー認証が必要な時は複数のファイルを同時に開くことができません" & vbCrLf & _
-                                            "制限を超えるファイルの起動を中止しました。", MsgBoxStyle.SystemModal, str_Mutex)
+                                            "制限を超えるファイルの起動を中止しました。", MsgBoxStyle.SystemModal, frmConfig.c_AppName)
                                     Exit Sub
                                 Else
                                     Exit Sub
@@ -193,11 +192,10 @@ Public Class clsStartUp
                                 ' ones remove their own queue entry and exit without a message.
                                 If intOpenStatus < 6 Then
                                     sec.strFilePathForDecryptOpen = FilePath
-                                    If sec.DecryptOpen(FilePath) = True Then
-                                    End If
+                                    sec.DecryptOpen(FilePath)
                                 ElseIf intOpenStatus = 6 Then
                                     MsgBox("複数選択して同時に開くファイルは「" & c_SimulOpenLimit & "」つに制限されています。" & vbCrLf & _
-                                            "制限を超えるファイルの起動を中止しました。", MsgBoxStyle.SystemModal, str_Mutex)
+                                            "制限を超えるファイルの起動を中止しました。", MsgBoxStyle.SystemModal, frmConfig.c_AppName)
                                     Exit Sub
                                 Else
                                     sec.DeleteOpenQueue(FilePath)
@@ -215,7 +213,7 @@ Public Class clsStartUp
                                     sec.DecryptFile(FilePath, blnIsHoldSourceDec)
                                 ElseIf intOpenStatus = 2 Then
                                     MsgBox("ユーザー認証が必要な時はこのアクションで複数のファイルを同時に復号化できません" & vbCrLf & _
-                                            "制限を超えるファイルの復号化を中止しました。", MsgBoxStyle.SystemModal, str_Mutex)
+                                            "制限を超えるファイルの復号化を中止しました。", MsgBoxStyle.SystemModal, frmConfig.c_AppName)
                                     Exit Sub
                                 Else
                                     Exit Sub
@@ -226,7 +224,7 @@ Public Class clsStartUp
                                     sec.DecryptFile(FilePath, blnIsHoldSourceDec)
                                 ElseIf intOpenStatus = 6 Then
                                     MsgBox("複数選択して同時に復号化できるファイルは「" & c_SimulOpenLimit & "」つに制限されています。" & vbCrLf & _
-                                            "制限を超えるファイルの復号化を中止しました。", MsgBoxStyle.SystemModal, str_Mutex)
+                                            "制限を超えるファイルの復号化を中止しました。", MsgBoxStyle.SystemModal, frmConfig.c_AppName)
                                     Exit Sub
                                 Else
                                     sec.DeleteOpenQueue(FilePath)

@@ -530,7 +530,7 @@ Partial Public Class frmConfig
                              & vbNewLine _
                              & "設定を開始しますか？"
 
-            Dim strPassword As String = "************** 重    要 **************" _
+            Dim strPasswordNotice As String = "************** 重    要 **************" _
                                 & vbNewLine _
                                 & "　初期パスワードは[ password ]です" _
                                 & vbNewLine _
@@ -556,12 +556,11 @@ Partial Public Class frmConfig
             SetMinimumConfig()
 
             If blnShowMsg Then
-                Dim intResult As Integer = MsgBox("初期設定を開始します" _
-                                                 & vbNewLine _
-                                                 & vbNewLine _
-                                                 & strMsg _
-                                                 , MsgBoxStyle.YesNo + vbMsgBoxSetForeground, "AutoCrypto初期設定")
-                If Not intResult = vbYes Then
+                If Not MsgBox("初期設定を開始します" _
+                              & vbNewLine _
+                              & vbNewLine _
+                              & strMsg _
+                              , MsgBoxStyle.YesNo + vbMsgBoxSetForeground, "AutoCrypto初期設定") = vbYes Then
                     strMsg = "初期設定を中止します。"
                     MsgBox(strMsg, vbOKOnly, "AutoCrypto")
                     Return 0
@@ -574,7 +573,7 @@ Partial Public Class frmConfig
                          & "安全のため、初期ユーザーパスワードは必ず変更して下さい。" _
                          & vbNewLine _
                          & vbNewLine _
-                         & strPassword
+                         & strPasswordNotice
                 MsgBox(strMsg, vbOKOnly + MsgBoxStyle.Information, "AutoCrypto初期設定")
                 Return 3
             Else
@@ -582,7 +581,7 @@ Partial Public Class frmConfig
                          & vbNewLine _
                          & "「設定」タブの[" & btnUnlock.Text & "]ボタンをクリックして設定して下さい。" _
                          & vbNewLine _
-                         & strPassword
+                         & strPasswordNotice
                 MsgBox(strMsg, vbOKOnly + MsgBoxStyle.Information, "AutoCrypto初期設定")
                 Return 1
             End If
@@ -637,9 +636,9 @@ Partial Public Class frmConfig
         Dim blnReturn As Boolean = True
         Dim strMsg As String
         Dim strFile As String
-        Dim strResult As String
+        Dim strKeyFile As String
         Dim blnEndImport As Boolean
-        Dim objPwfrm As frmPassword
+        Dim frmPswd As frmPassword
 
         Try
             'フォルダを設定
@@ -693,7 +692,7 @@ Partial Public Class frmConfig
                 ' One password dialog is reused for every key found. ShowDialog hides rather than
                 ' disposes the form on close, and the fields are cleared after each key so the
                 ' next prompt starts empty.
-                objPwfrm = New frmPassword()
+                frmPswd = New frmPassword()
                 '既存の鍵を探す
                 For Each strFile In IO.Directory.GetFiles(strKeyRing)
                     strFile = System.IO.Path.GetFileName(strFile)
@@ -706,11 +705,11 @@ Partial Public Class frmConfig
                                         & vbNewLine _
                                         & "鍵の名前:'" & strFile
                             If MsgBox(strMsg, vbYesNo, "鍵の設定") = vbYes Then
-                                objPwfrm.Text = "AutoCrypto_鍵インポート"
+                                frmPswd.Text = "AutoCrypto_鍵インポート"
 
-                                objPwfrm.ShowDialog()
+                                frmPswd.ShowDialog()
 
-                                strPasswordCheck = objPwfrm.tbxPasswordCheck.Text
+                                strPasswordCheck = frmPswd.tbxPasswordCheck.Text
                                 ' An empty confirmation password skips registration of this key.
                                 If Not strPasswordCheck = "" Then
                                     If KeyRegistration(strFile, strPasswordCheck) Then
@@ -731,13 +730,13 @@ Partial Public Class frmConfig
                                         End If
                                     End If
                                 End If
-                                objPwfrm.tbxPassword.Text = ""
-                                objPwfrm.tbxPasswordCheck.Text = ""
+                                frmPswd.tbxPassword.Text = ""
+                                frmPswd.tbxPasswordCheck.Text = ""
                             End If
                         End If
                     End If
                 Next
-                objPwfrm.Dispose()
+                frmPswd.Dispose()
 
                 'インポート確認
                 blnEndImport = False
@@ -772,7 +771,7 @@ Partial Public Class frmConfig
                 ' after it; for example, user1 gives user1.dat.
                 strAppUser = Environment.UserName
 
-                strResult = strAppUser & c_KeyFileExtension
+                strKeyFile = strAppUser & c_KeyFileExtension
                 If blnShowMsg Then
                     strMsg = "通常使用する鍵を作成しますか？"
                     If MsgBox(strMsg, vbYesNo, "鍵の設定") = vbYes Then
@@ -781,14 +780,14 @@ Partial Public Class frmConfig
                                     & "鍵パスワードを自動生成すると暗号化の強度が増します。"
                         If MsgBox(strMsg, vbYesNo, "鍵パスワード自動生成") = vbYes Then
 
-                            If AutoCreateKey(strResult, True) Then
+                            If AutoCreateKey(strKeyFile, True) Then
                                 blnReturn = True
                             Else
                                 blnReturn = False
                             End If
 
                         Else
-                            If CreateKey(strResult, strAppUser) Then
+                            If CreateKey(strKeyFile, strAppUser) Then
                                 blnReturn = True
                             Else
                                 blnReturn = False
@@ -799,7 +798,7 @@ Partial Public Class frmConfig
                     End If
                 Else
                     ' Without messages, a key with a generated password is always created.
-                    If AutoCreateKey(strResult, False) Then
+                    If AutoCreateKey(strKeyFile, False) Then
                         blnReturn = True
                     Else
                         blnReturn = False
@@ -807,8 +806,8 @@ Partial Public Class frmConfig
                 End If
                 If blnReturn Then
                     'strPasswordCheck登録
-                    If KeyRegistration(strResult, strPasswordCheck) Then
-                        strDefaultKey = strResult
+                    If KeyRegistration(strKeyFile, strPasswordCheck) Then
+                        strDefaultKey = strKeyFile
                         cbxDefaultKey.Text = strDefaultKey
                         cbxTempUseKey.Text = strDefaultKey
                     Else
@@ -877,7 +876,7 @@ Partial Public Class frmConfig
             Return blnReturn
 
         Catch ex As Exception
-            If Not objPwfrm Is Nothing Then objPwfrm.Dispose()
+            If Not frmPswd Is Nothing Then frmPswd.Dispose()
             MsgBox(ex.Message, vbOKOnly + vbCritical, "設定ウィザードエラー")
         End Try
     End Function

@@ -321,10 +321,9 @@ Public Class frmPassword
 	Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
 											Handles btnCancel.Click
 
-		Dim strFormText As String = Me.Text
 		' In this mode both fields are cleared. Other modes keep tbxPassword, and the Closing
 		' handler clears only the confirmation.
-		If strFormText = "AutoCrypto_公開鍵インポート" Then
+		If Me.Text = "AutoCrypto_公開鍵インポート" Then
 			' 公開鍵インポートでは公開鍵名と詳細説明を一旦クリア
 			tbxPassword.Text = ""
 			tbxPasswordCheck.Text = ""
@@ -338,9 +337,9 @@ Public Class frmPassword
 	''' <summary>
 	''' Whitespace-only text counts as input; only an empty string is rejected.
 	''' </summary>
-	Private Function PasswordInputCheck(ByVal strPasswordCheck As String) As Boolean
+	Private Function PasswordInputCheck(ByVal strInput As String) As Boolean
 
-		If strPasswordCheck <> "" Then Return True
+		If strInput <> "" Then Return True
 		Return False
 
 	End Function
@@ -385,9 +384,7 @@ Public Class frmPassword
 
 		Me.Activate()
 
-		Dim strFormText As String = Me.Text
-
-		Select Case strFormText
+		Select Case Me.Text
 
 			Case "AutoCrypto_ユーザー認証"
 

@@ -37,19 +37,19 @@ Public Class Form1
         Dim myWSH = CreateObject("WScript.Shell")
 
         Try
-            Dim myDocuments As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
+            Dim strShortcutFolder As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
             strAppDirectory = Application.ExecutablePath
             ' Cuts the executable path at its last separator to leave its folder, so
             ' "C:\Tools\ShortcutMaker.exe" becomes "C:\Tools". AutoCrypto.exe is expected in that
             ' same folder.
             strAppDirectory = Mid(strAppDirectory, 1, InStrRev(strAppDirectory, System.IO.Path.DirectorySeparatorChar) - 1)
             With fdlgWatchFolder
-                .SelectedPath = myDocuments
+                .SelectedPath = strShortcutFolder
                 .Description = "AutoCryptoのショートカットを作成する場所を選択して下さい。" & vbCrLf & "作成したショートカットにファイルをドラッグアンドドロップすると暗号化/復号化します。"
                 If .ShowDialog() = Windows.Forms.DialogResult.OK Then
-                    myDocuments = .SelectedPath
+                    strShortcutFolder = .SelectedPath
                     Dim myShortcut
-                    myShortcut = myWSH.CreateShortcut(myDocuments & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.lnk")
+                    myShortcut = myWSH.CreateShortcut(strShortcutFolder & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.lnk")
                     With myShortcut
                         .TargetPath = strAppDirectory & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.exe"
                         ' WindowStyle 1 opens the target in a normal window.
@@ -59,7 +59,7 @@ Public Class Form1
                         .Description = "自動暗号化ツール"
                         ' The working directory is the folder holding the shortcut, not the folder
                         ' holding AutoCrypto.exe.
-                        .WorkingDirectory = myDocuments
+                        .WorkingDirectory = strShortcutFolder
                         .Save()
                     End With
                     Return True
@@ -76,12 +76,9 @@ Public Class Form1
     End Function
 
     Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
-        Dim i As Integer
-
         ' GetProcessesByName matches names without the ".exe" extension, which is why the bare
         ' c_AppName works here.
-        i = CountProcessModule(c_AppName)
-        If i = 0 Then
+        If CountProcessModule(c_AppName) = 0 Then
             If MsgBox("AutoCryptoを起動します。", MsgBoxStyle.OKCancel, c_AppName) = MsgBoxResult.Ok Then
                 ' Shell throws when AutoCrypto is not beside this program; the form still closes.
                 Try
@@ -96,7 +93,7 @@ Public Class Form1
     End Sub
 
     Private Sub btnMakeDefault_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnMakeDefault.Click
-        Dim strCheck As String = ""
+        Dim strFolderNames As String = ""
 
         Try
             strAppDirectory = System.IO.Path.GetDirectoryName(Application.ExecutablePath)
@@ -107,13 +104,13 @@ Public Class Form1
             ' This first line assigns the string instead of appending to it, so every click starts
             ' from empty. The order matches MakeDefault, and an empty string means nothing is
             ' checked.
-            If chkStartup.Checked Then strCheck = "「スタートアップ」"
-            If chkDesktop.Checked Then strCheck &= "「デスクトップ」"
-            If chkSendTo.Checked Then strCheck &= "「送るメニュー」"
-            If strCheck <> "" Then
-                If MsgBox(strCheck & "にショートカットを作成します。", MsgBoxStyle.OKCancel, c_AppName) = MsgBoxResult.Ok Then
+            If chkStartup.Checked Then strFolderNames = "「スタートアップ」"
+            If chkDesktop.Checked Then strFolderNames &= "「デスクトップ」"
+            If chkSendTo.Checked Then strFolderNames &= "「送るメニュー」"
+            If strFolderNames <> "" Then
+                If MsgBox(strFolderNames & "にショートカットを作成します。", MsgBoxStyle.OKCancel, c_AppName) = MsgBoxResult.Ok Then
                     If MakeDefault() = True Then
-                        MsgBox(strCheck & "にショートカットを作成しました。")
+                        MsgBox(strFolderNames & "にショートカットを作成しました。")
                         Exit Sub
                     Else
                         MsgBox("ショートカットを作成できませんでした。")
@@ -135,43 +132,43 @@ Public Class Form1
         Dim myWSH = CreateObject("WScript.Shell")
 
         Try
-            Dim myDocuments As String
+            Dim strShortcutFolder As String
             If chkStartup.Checked = True Then
-                myDocuments = Environment.GetFolderPath(Environment.SpecialFolder.Startup)
+                strShortcutFolder = Environment.GetFolderPath(Environment.SpecialFolder.Startup)
                 Dim myShortcut
-                myShortcut = myWSH.CreateShortcut(myDocuments & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.lnk")
+                myShortcut = myWSH.CreateShortcut(strShortcutFolder & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.lnk")
                 With myShortcut
                     .TargetPath = strAppDirectory & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.exe"
                     .WindowStyle = 1
                     .IconLocation = strAppDirectory & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.exe, 0"
                     .Description = "自動暗号化ツール"
-                    .WorkingDirectory = myDocuments
+                    .WorkingDirectory = strShortcutFolder
                     .Save()
                 End With
             End If
             If chkDesktop.Checked = True Then
-                myDocuments = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
+                strShortcutFolder = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
                 Dim myShortcut
-                myShortcut = myWSH.CreateShortcut(myDocuments & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.lnk")
+                myShortcut = myWSH.CreateShortcut(strShortcutFolder & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.lnk")
                 With myShortcut
                     .TargetPath = strAppDirectory & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.exe"
                     .WindowStyle = 1
                     .IconLocation = strAppDirectory & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.exe, 0"
                     .Description = "自動暗号化ツール"
-                    .WorkingDirectory = myDocuments
+                    .WorkingDirectory = strShortcutFolder
                     .Save()
                 End With
             End If
             If chkSendTo.Checked = True Then
-                myDocuments = Environment.GetFolderPath(Environment.SpecialFolder.SendTo)
+                strShortcutFolder = Environment.GetFolderPath(Environment.SpecialFolder.SendTo)
                 Dim myShortcut
-                myShortcut = myWSH.CreateShortcut(myDocuments & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.lnk")
+                myShortcut = myWSH.CreateShortcut(strShortcutFolder & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.lnk")
                 With myShortcut
                     .TargetPath = strAppDirectory & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.exe"
                     .WindowStyle = 1
                     .IconLocation = strAppDirectory & System.IO.Path.DirectorySeparatorChar & "AutoCrypto.exe, 0"
                     .Description = "自動暗号化ツール"
-                    .WorkingDirectory = myDocuments
+                    .WorkingDirectory = strShortcutFolder
                     .Save()
                 End With
             End If
@@ -184,14 +181,10 @@ Public Class Form1
     End Function
     Private Function CountProcessModule(ByVal strProcessModule As String) As Integer
         Try
-            Dim Procs() As System.Diagnostics.Process
-
             ' When no process has this name, GetProcessesByName returns an empty array. UBound of
             ' an empty array is -1, so the count comes out as 0.
-            Procs = System.Diagnostics.Process.GetProcessesByName(strProcessModule)
-
             'プロセス数
-            Return UBound(Procs) + 1
+            Return UBound(System.Diagnostics.Process.GetProcessesByName(strProcessModule)) + 1
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "起動プロセスモジュール数取得エラー")
         End Try
