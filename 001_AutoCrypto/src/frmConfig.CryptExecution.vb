@@ -9,23 +9,6 @@ Imports System.text.RegularExpressions
 Partial Public Class frmConfig
     Inherits System.Windows.Forms.Form
 
-#Region "定数群"
-    'ファイルの拡張子
-
-    'レジストリサブキー名
-#End Region
-
-#Region "変数"
-    'ユーザフォルダ
-
-    'パスワード鍵リング
-
-    'ランチから指定されるモード
-    '0:AutoCryptoを開く
-    '1:レジストリへの書き込み終了
-
-#End Region
-
 #Region "private関数群"
     '一般
     '*********************************************************
@@ -162,19 +145,19 @@ Partial Public Class frmConfig
     '        strFullPath   [IN]  元のファイルパス
     '*********************************************************
     Private Function GetFilePathSuffix(ByVal strFullPath As String) As String
-        Dim strLimit As String = "("
-        Dim strLimitClose As String = ")"
+        Dim strParenOpen As String = "("
+        Dim strParenClose As String = ")"
         Dim strFolder As String
         Dim strFileName As String
         Dim strFileExtension As String
         Dim strSearchFileName As String
-        Dim blnExistEncryptedFile As Boolean
+        Dim blnSimilarName As Boolean
         Dim blnSearchEncryptedFile As Boolean
         Dim intNameLen As Integer
         Dim intIndexNumber As Integer
-        Dim intIncrement As Integer
+        Dim intFoundNumber As Integer
 
-        blnExistEncryptedFile = False
+        blnSimilarName = False
         intIndexNumber = 0
 
         Try
@@ -198,19 +181,13 @@ Partial Public Class frmConfig
 
             '**********以下接尾辞を検索***********
             '-----ファイル名を検索し添字を取得し、最大のものに+1する----
-            Dim items As String()
-
             ' Only files directly in the target's folder are compared; subfolders are not
             ' searched.
-            items = Directory.GetFiles(strFolder)
-
-            For Each item As String In items
-                strSearchFileName = item
-
-                strSearchFileName = Path.GetFileName(strSearchFileName)
+            For Each item As String In Directory.GetFiles(strFolder)
+                strSearchFileName = Path.GetFileName(item)
                 '最後が暗号化ファイルであれば暗号化前のファイル名で検索する
                 If Mid(strSearchFileName, 1, intNameLen) = strFileName Then
-                    blnExistEncryptedFile = True
+                    blnSimilarName = True
 
                     ' An encrypted match such as report(4).txt.cry loses .cry here and .txt below,
                     ' leaving (4) after the base name.
@@ -219,30 +196,30 @@ Partial Public Class frmConfig
                         strSearchFileName = System.IO.Path.GetFileNameWithoutExtension(strSearchFileName)
                     End If
                 Else
-                    blnExistEncryptedFile = False
+                    blnSimilarName = False
                 End If
 
-                If blnExistEncryptedFile Then
+                If blnSimilarName Then
                     strSearchFileName = System.IO.Path.GetFileNameWithoutExtension(strSearchFileName)
 
                     '類似ファイル図分省略
                     strSearchFileName = Mid(strSearchFileName, intNameLen + 1, Len(strSearchFileName) - intNameLen)
 
                     '先頭文字が（なら文字列を切り取る
-                    If Mid(strSearchFileName, 1, 1) = strLimit Then
+                    If Mid(strSearchFileName, 1, 1) = strParenOpen Then
                         strSearchFileName = Mid(strSearchFileName, 2, Len(strSearchFileName) - 1)
                         '最終文字が)なら文字列を切り取る
-                        If Microsoft.VisualBasic.Right(strSearchFileName, 1) = strLimitClose Then
+                        If Microsoft.VisualBasic.Right(strSearchFileName, 1) = strParenClose Then
                             strSearchFileName = Mid(strSearchFileName, 1, Len(strSearchFileName) - 1)
 
                             If Microsoft.VisualBasic.IsNumeric(strSearchFileName) Then
-                                intIncrement = CInt(strSearchFileName)
+                                intFoundNumber = CInt(strSearchFileName)
 
                                 ' Keeps the highest number seen. With no numbered match the index
                                 ' stays 0 and the result ends in (1); with (1) and (5) present the
                                 ' new name uses (6).
-                                If intIndexNumber < intIncrement Then
-                                    intIndexNumber = intIncrement
+                                If intIndexNumber < intFoundNumber Then
+                                    intIndexNumber = intFoundNumber
                                 End If
                             End If
                         End If
@@ -251,7 +228,7 @@ Partial Public Class frmConfig
             Next
 
             strFullPath = strFolder & System.IO.Path.DirectorySeparatorChar _
-                            & strFileName & strLimit & CStr(intIndexNumber + 1) & strLimitClose & strFileExtension
+                            & strFileName & strParenOpen & (intIndexNumber + 1) & strParenClose & strFileExtension
 
             If blnSearchEncryptedFile Then strFullPath = strFullPath & c_DefaultExtension
 
@@ -363,16 +340,16 @@ Partial Public Class frmConfig
     Private Function EncryptExecution(ByVal strFullPath As String, _
                                       ByVal blnHoldSource As Boolean, _
                                       ByVal blnUseKey As Boolean) As Boolean
-        Dim frmOrg As New frmSplash
+        Dim frmSpl As New frmSplash
         Try
             Dim strPlaneFileName As String
             Dim strTempFilePath As String
             Dim strRandomHead As String
 
             strPlaneFileName = System.IO.Path.GetFileName(strFullPath)
-            frmOrg.lblSplashTitle.Text = "暗号化しています" & vbCrLf & strPlaneFileName
-            frmOrg.Show()
-            frmOrg.Refresh()
+            frmSpl.lblSplashTitle.Text = "暗号化しています" & vbCrLf & strPlaneFileName
+            frmSpl.Show()
+            frmSpl.Refresh()
 
             strTempFilePath = strUserFolder _
                   & Path.DirectorySeparatorChar _
@@ -416,15 +393,15 @@ Partial Public Class frmConfig
                 If File.Exists(strTempFilePath) Then File.Delete(strTempFilePath)
             End If
 
-            frmOrg.Close()
-            frmOrg.Dispose()
-            frmOrg = Nothing
+            frmSpl.Close()
+            frmSpl.Dispose()
+            frmSpl = Nothing
 
             '一連の処理が正常終了した時点でTrueを返す
             Return EncryptExecution
 
         Catch ex As Exception
-            frmOrg.Dispose()
+            frmSpl.Dispose()
             Return False
         End Try
     End Function
@@ -779,7 +756,7 @@ Partial Public Class frmConfig
     Private Function DecryptExecution(ByVal strFullPath As String, _
                                       ByVal blnHoldSource As Boolean, _
                                       ByVal blnUseKey As Boolean) As Boolean
-        Dim frmOrg As frmSplash = Nothing
+        Dim frmSpl As frmSplash = Nothing
         Try
             Dim strFileName As String
             Dim strPlaneFileName As String
@@ -791,10 +768,10 @@ Partial Public Class frmConfig
             ' file.
             strPlaneFileName = Mid(strFileName, 1, Len(strFileName) - 4)
 
-            frmOrg = New frmSplash
-            frmOrg.lblSplashTitle.Text = "復号化しています" & vbCrLf & strFileName
-            frmOrg.Show()
-            frmOrg.Refresh()
+            frmSpl = New frmSplash
+            frmSpl.lblSplashTitle.Text = "復号化しています" & vbCrLf & strFileName
+            frmSpl.Show()
+            frmSpl.Refresh()
 
             strTempFilePath = strUserFolder _
                   & Path.DirectorySeparatorChar _
@@ -823,12 +800,12 @@ Partial Public Class frmConfig
                 If File.Exists(strTempFilePath) Then File.Delete(strTempFilePath)
             End If
 
-            frmOrg.Close()
-            frmOrg.Dispose()
-            frmOrg = Nothing
+            frmSpl.Close()
+            frmSpl.Dispose()
+            frmSpl = Nothing
 
         Catch ex As Exception
-            If Not frmOrg Is Nothing Then frmOrg.Dispose()
+            If Not frmSpl Is Nothing Then frmSpl.Dispose()
             MsgBox(ex.Message, MsgBoxStyle.Critical, "復号化実行エラー")
             Return False
         End Try

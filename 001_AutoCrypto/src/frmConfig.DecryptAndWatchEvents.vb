@@ -1,66 +1,6 @@
 Partial Public Class frmConfig
     Inherits System.Windows.Forms.Form
 
-#Region "レジストリキー定数定義"
-    'レジストリキー定数定義,暗号キュー
-
-    '復号化キュー
-
-    '使用中ファイル
-
-    '復号化した暗号化ファイル
-
-    '処理中ファイル
-#End Region
-
-#Region "アプリケーション情報取得"
-    'アプリケーション情報格納変数定義
-
-    'ユーザフォルダパス
-
-    '鍵フォルダパス
-
-    '自動起動を行うか
-    'スタートアップ起動の場合1,自動起動の場合2が入る。
-
-    'パスワード
-
-#End Region
-
-#Region "暗号化・複合化処理"
-    'class_cryptoクラス参照
-
-    '鍵・IVファイル名
-
-    '鍵・IVファイルのパス
-
-    '復号化したファイルをすぐに暗号化しないように待つ秒数
-
-    '復号化した暗号化ファイルのパス
-#End Region
-
-#Region "暗号化ファイル自動暗号化用変数"
-    '監視中のファイルがFSW中にあるか
-#End Region
-
-#Region "ファイル暗号化ボタン変数"
-    '全てのファイルに对して使用する鍵ファイルを設定するか
-
-    '一時停止するか
-
-    'タイマードライブウォッチをバイパスするか
-#End Region
-
-#Region "鍵ファイル情報"
-    'デフォルトの鍵ファイル名
-
-    '鍵ファイル一覧データ
-
-    '一時的に使用する鍵ファイル名
-#End Region
-
-    'ドライブ監視タイマー
-
 #Region "復号化実行処理(スプラッシュなし)"
     'スプラッシュを表示せずに復号化を実行する。
     Private Function DecryptExecutionNoSplash(ByVal strFullPath As String, ByVal blnHoldSource As Boolean) As Boolean
@@ -142,8 +82,6 @@ Partial Public Class frmConfig
 
             If Not DecryptedFileCheck(strFullPath) Then Return 2
 
-            strFileName = IO.Path.GetFileName(strFullPath)
-
             If IsEncrypted(strFullPath) Then
                 strFileName = GetFileNameByFullPath(strFullPath)
                 strTargetFileName = Mid(strFileName, 1, Len(strFileName) - 4)
@@ -182,8 +120,7 @@ Partial Public Class frmConfig
             ' change events on this path are ignored while decryption runs. In pause mode nothing
             ' is written, and the watcher is not suppressed.
             If blnPause = False Then
-                dtmExpireFile = Now
-                dtmExpireFile = dtmExpireFile.AddDays(30)
+                dtmExpireFile = Now.AddDays(30)
                 SaveSetting("AutoCrypto", c_DecryptFilesSubKey, strPlaneFilePath, CStr(dtmExpireFile))
             End If
 
@@ -236,8 +173,6 @@ Partial Public Class frmConfig
             ' folder-watch events.
             If Not DecryptedFileAutoCheck(strFullPath) Then Return 2
 
-            strFileName = IO.Path.GetFileName(strFullPath)
-
             If IsEncrypted(strFullPath) Then
                 strFileName = GetFileNameByFullPath(strFullPath)
                 strTargetFileName = Mid(strFileName, 1, Len(strFileName) - 4)
@@ -266,8 +201,7 @@ Partial Public Class frmConfig
             End If
 
             If blnPause = False Then
-                dtmExpireFile = Now
-                dtmExpireFile = dtmExpireFile.AddDays(30)
+                dtmExpireFile = Now.AddDays(30)
                 SaveSetting("AutoCrypto", c_DecryptFilesSubKey, strPlaneFilePath, CStr(dtmExpireFile))
             End If
 
@@ -309,11 +243,10 @@ Partial Public Class frmConfig
         Dim intResult As Integer = 1
 
         '復号化ファイルの有効期限
-        Dim dtmExpireFile As Date = Now
         ' The expiry is computed before any check so the same 30-day stamp can be written below.
         ' For example, a run started now suppresses the watcher until 30 days later unless it is
         ' reset.
-        dtmExpireFile = dtmExpireFile.AddDays(30)
+        Dim dtmExpireFile As Date = Now.AddDays(30)
 
 #Region "キーオブジェクト"
         Try
@@ -329,9 +262,6 @@ Partial Public Class frmConfig
 #End Region
 
 #Region "復号化処理"
-            '対象ファイル名を取得する
-            Dim strFileName As String = IO.Path.GetFileName(strFullPath)
-
             ' With a key file chosen for all files, the temporary key (or the default) supplies
             ' both the salt/IV file and its registered password. Otherwise only a typed password
             ' is set, and SaltIVFile keeps whatever value it already had.
@@ -707,7 +637,6 @@ Partial Public Class frmConfig
     Private Function CorrectCharactors(ByVal strOriginalFile As String) As String
         Dim strFolder As String
         Dim strFile As String
-        Dim strCompare As String
         Dim strTarget As String
 
         Try
@@ -719,8 +648,7 @@ Partial Public Class frmConfig
             ' match gives "".
             For Each strFile In IO.Directory.GetFiles(strFolder)
                 strFile = IO.Path.GetFileName(strFile)
-                strCompare = strFile
-                If strCompare.ToLower() = strTarget.ToLower() Then
+                If strFile.ToLower() = strTarget.ToLower() Then
                     Return strFolder & IO.Path.DirectorySeparatorChar & strFile
                 End If
             Next
@@ -772,8 +700,7 @@ Partial Public Class frmConfig
     'ファイルを暗号化する。
     Public Function EncryptFile(ByVal strFilePath As String, ByVal blnHoldSource As Boolean, ByVal blnEncryptedFileCheck As Boolean) As Boolean
         Dim blnResult As Boolean = False
-        Dim dtmExpireFile As Date = Now
-        dtmExpireFile = dtmExpireFile.AddDays(30)
+        Dim dtmExpireFile As Date = Now.AddDays(30)
 
         Try
             ' Exit Function returns False for files that cannot be encrypted.

@@ -17,23 +17,23 @@ Partial Public Class frmConfig
                 Exit Sub
             End If
 
-            Dim intLen As Integer = InStr(strListItems, ",")
-            Dim intLen2 As Integer = InStr(strSubitems, ",")
+            Dim intCommaPos As Integer = InStr(strListItems, ",")
+            Dim intSubCommaPos As Integer = InStr(strSubitems, ",")
             Dim objitm As ListViewItem
             Dim strTemp As String
 
             ' strSubitems needs at least as many commas as strListItems. Otherwise Mid is given a
             ' negative length and throws, the exception is swallowed, and the view keeps only the
             ' rows added so far.
-            Do While intLen > 0
-                strTemp = Mid(strListItems, 1, intLen - 1)
+            Do While intCommaPos > 0
+                strTemp = Mid(strListItems, 1, intCommaPos - 1)
                 objitm = objListView.Items.Add(strTemp)
-                strListItems = Mid(strListItems, intLen + 1, Len(strListItems) - intLen)
-                intLen = InStr(strListItems, ",")
-                strTemp = Mid(strSubitems, 1, intLen2 - 1)
+                strListItems = Mid(strListItems, intCommaPos + 1, Len(strListItems) - intCommaPos)
+                intCommaPos = InStr(strListItems, ",")
+                strTemp = Mid(strSubitems, 1, intSubCommaPos - 1)
                 objitm.SubItems.Add(strTemp)
-                strSubitems = Mid(strSubitems, intLen2 + 1, Len(strSubitems) - intLen2)
-                intLen2 = InStr(strSubitems, ",")
+                strSubitems = Mid(strSubitems, intSubCommaPos + 1, Len(strSubitems) - intSubCommaPos)
+                intSubCommaPos = InStr(strSubitems, ",")
             Loop
 
             ' The text after the last comma becomes the final row. Any extra subitems stay joined
@@ -59,14 +59,12 @@ Partial Public Class frmConfig
                 Exit Sub
             End If
 
-            Dim intLen As Integer = InStr(strItems, ",")
+            Dim intCommaPos As Integer = InStr(strItems, ",")
 
-            Do While intLen > 0
-                Dim strTemp As String
-                strTemp = Mid(strItems, 1, intLen - 1)
-                objComboBox.Items.Add(strTemp)
-                strItems = Mid(strItems, intLen + 1, Len(strItems) - intLen)
-                intLen = InStr(strItems, ",")
+            Do While intCommaPos > 0
+                objComboBox.Items.Add(Mid(strItems, 1, intCommaPos - 1))
+                strItems = Mid(strItems, intCommaPos + 1, Len(strItems) - intCommaPos)
+                intCommaPos = InStr(strItems, ",")
             Loop
 
             objComboBox.Items.Add(strItems)
@@ -112,8 +110,7 @@ Partial Public Class frmConfig
     ''' </summary>
     Public Function IsSupportOS() As Boolean
 
-        Dim strOSFrame As String = Environment.OSVersion.ToString
-        If InStr(strOSFrame, "Microsoft Windows NT") > 0 OrElse Environment.OSVersion.Platform = PlatformID.Unix Then
+        If InStr(Environment.OSVersion.ToString, "Microsoft Windows NT") > 0 OrElse Environment.OSVersion.Platform = PlatformID.Unix Then
             Return True
         Else
             Return False
@@ -276,8 +273,7 @@ Partial Public Class frmConfig
         Try
             Dim strMyDocuments As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
 
-            Dim strUserFolder As String = strMyDocuments & System.IO.Path.DirectorySeparatorChar & "AutoCrypto"
-            Return strUserFolder
+            Return strMyDocuments & System.IO.Path.DirectorySeparatorChar & "AutoCrypto"
         Catch
             Return ""
         End Try
@@ -291,8 +287,7 @@ Partial Public Class frmConfig
 
             ' Places the key ring inside the default user folder, for example
             ' "<Documents>\AutoCrypto\ACKeyRing".
-            Dim strKeyRing As String = strMyDocuments & System.IO.Path.DirectorySeparatorChar & "AutoCrypto" & System.IO.Path.DirectorySeparatorChar & c_KeyRingSubKey
-            Return strKeyRing
+            Return strMyDocuments & System.IO.Path.DirectorySeparatorChar & "AutoCrypto" & System.IO.Path.DirectorySeparatorChar & c_KeyRingSubKey
         Catch
             Return ""
         End Try
@@ -303,8 +298,7 @@ Partial Public Class frmConfig
 
         Try
             Dim strDesktop As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
-            Dim strWatchFolder As String = strDesktop & System.IO.Path.DirectorySeparatorChar & c_DefaultWatchFolder
-            Return strWatchFolder
+            Return strDesktop & System.IO.Path.DirectorySeparatorChar & c_DefaultWatchFolder
         Catch
             Return ""
         End Try
@@ -318,30 +312,30 @@ Partial Public Class frmConfig
     Private Function SetDefaultUserFolder(ByVal blnShowMsg As Boolean) As Boolean
 
         Try
-            Dim strUserFolder As String = GetDefaultUserFolder()
-            If strUserFolder <> "" Then
+            Dim strDefaultFolder As String = GetDefaultUserFolder()
+            If strDefaultFolder <> "" Then
                 If blnShowMsg Then
                     If MsgBox("あなたが自由に読み書きできる場所に作業フォルダを用意する必要があります。" + vbCrLf _
-                            + "既定の場所は'" + strUserFolder + "'です。" + vbCrLf + vbCrLf + "作業フォルダを既定の場所としますか？", MsgBoxStyle.YesNo, "AutoCrypto初期設定") = MsgBoxResult.Yes Then
-                        Me.strUserFolder = strUserFolder
-                        tbxUserFolder.Text = strUserFolder
-                        If Directory.Exists(strUserFolder) = False Then
-                            Directory.CreateDirectory(strUserFolder)
+                            + "既定の場所は'" + strDefaultFolder + "'です。" + vbCrLf + vbCrLf + "作業フォルダを既定の場所としますか？", MsgBoxStyle.YesNo, "AutoCrypto初期設定") = MsgBoxResult.Yes Then
+                        Me.strUserFolder = strDefaultFolder
+                        tbxUserFolder.Text = strDefaultFolder
+                        If Directory.Exists(strDefaultFolder) = False Then
+                            Directory.CreateDirectory(strDefaultFolder)
                         End If
                         ' The subkey is written only after the folder exists, so a failed create
                         ' leaves the stored setting as it was.
-                        SetSubKeyValue(c_UserFolderSubKey, strUserFolder)
+                        SetSubKeyValue(c_UserFolderSubKey, strDefaultFolder)
                         Return True
                     Else
                         Return False
                     End If
                 Else
-                    Me.strUserFolder = strUserFolder
-                    tbxUserFolder.Text = strUserFolder
-                    If Directory.Exists(strUserFolder) = False Then
-                        Directory.CreateDirectory(strUserFolder)
+                    Me.strUserFolder = strDefaultFolder
+                    tbxUserFolder.Text = strDefaultFolder
+                    If Directory.Exists(strDefaultFolder) = False Then
+                        Directory.CreateDirectory(strDefaultFolder)
                     End If
-                    SetSubKeyValue(c_UserFolderSubKey, strUserFolder)
+                    SetSubKeyValue(c_UserFolderSubKey, strDefaultFolder)
                     Return True
                 End If
             Else
@@ -357,28 +351,28 @@ Partial Public Class frmConfig
 
         Try
             ' The default config folder is the same path as the default user folder.
-            Dim strUserFolder As String = GetDefaultUserFolder()
-            If strUserFolder <> "" Then
+            Dim strDefaultFolder As String = GetDefaultUserFolder()
+            If strDefaultFolder <> "" Then
                 If blnShowMsg Then
                     If MsgBox("設定ファイルの保存先を決めて下さい。" + vbCrLf _
-                            + "既定の保存先は'" + strUserFolder + "'というフォルダです。" + vbCrLf + vbCrLf + "設定ファイルの保存先を既定の保存先としますか？", MsgBoxStyle.YesNo, "AutoCrypto初期設定") = MsgBoxResult.Yes Then
-                        strConfigFolder = strUserFolder
-                        tbxConfigFolder.Text = strUserFolder
-                        If Directory.Exists(strUserFolder) = False Then
-                            Directory.CreateDirectory(strUserFolder)
+                            + "既定の保存先は'" + strDefaultFolder + "'というフォルダです。" + vbCrLf + vbCrLf + "設定ファイルの保存先を既定の保存先としますか？", MsgBoxStyle.YesNo, "AutoCrypto初期設定") = MsgBoxResult.Yes Then
+                        strConfigFolder = strDefaultFolder
+                        tbxConfigFolder.Text = strDefaultFolder
+                        If Directory.Exists(strDefaultFolder) = False Then
+                            Directory.CreateDirectory(strDefaultFolder)
                         End If
-                        SetSubKeyValue(c_ConfigFolderSubKey, strUserFolder)
+                        SetSubKeyValue(c_ConfigFolderSubKey, strDefaultFolder)
                         Return True
                     Else
                         Return False
                     End If
                 Else
-                    strConfigFolder = strUserFolder
-                    tbxConfigFolder.Text = strUserFolder
-                    If Directory.Exists(strUserFolder) = False Then
-                        Directory.CreateDirectory(strUserFolder)
+                    strConfigFolder = strDefaultFolder
+                    tbxConfigFolder.Text = strDefaultFolder
+                    If Directory.Exists(strDefaultFolder) = False Then
+                        Directory.CreateDirectory(strDefaultFolder)
                     End If
-                    SetSubKeyValue(c_ConfigFolderSubKey, strUserFolder)
+                    SetSubKeyValue(c_ConfigFolderSubKey, strDefaultFolder)
                     Return True
                 End If
             Else
@@ -393,27 +387,27 @@ Partial Public Class frmConfig
     Private Function SetDefaultKeyRing(ByVal blnShowMsg As Boolean) As Boolean
 
         Try
-            Dim strKeyRing As String = GetDefaultKeyRing()
+            Dim strDefaultKeyRing As String = GetDefaultKeyRing()
             If blnShowMsg Then
                 If MsgBox("鍵ホルダの保存先を決めて下さい。" + vbCrLf _
-                        + "既定の保存先は'" + strKeyRing + "'というフォルダです。" + vbCrLf + vbCrLf + "鍵ホルダの保存先を既定の保存先としますか？", MsgBoxStyle.YesNo, "AutoCrypto初期設定") = MsgBoxResult.Yes Then
-                    Me.strKeyRing = strKeyRing
-                    tbxKeyRing.Text = strKeyRing
-                    If Directory.Exists(strKeyRing) = False Then
-                        Directory.CreateDirectory(strKeyRing)
+                        + "既定の保存先は'" + strDefaultKeyRing + "'というフォルダです。" + vbCrLf + vbCrLf + "鍵ホルダの保存先を既定の保存先としますか？", MsgBoxStyle.YesNo, "AutoCrypto初期設定") = MsgBoxResult.Yes Then
+                    Me.strKeyRing = strDefaultKeyRing
+                    tbxKeyRing.Text = strDefaultKeyRing
+                    If Directory.Exists(strDefaultKeyRing) = False Then
+                        Directory.CreateDirectory(strDefaultKeyRing)
                     End If
-                    SetSubKeyValue(c_KeyRingSubKey, strKeyRing)
+                    SetSubKeyValue(c_KeyRingSubKey, strDefaultKeyRing)
                     Return True
                 Else
                     Return False
                 End If
             Else
-                Me.strKeyRing = strKeyRing
-                tbxKeyRing.Text = strKeyRing
-                If Directory.Exists(strKeyRing) = False Then
-                    Directory.CreateDirectory(strKeyRing)
+                Me.strKeyRing = strDefaultKeyRing
+                tbxKeyRing.Text = strDefaultKeyRing
+                If Directory.Exists(strDefaultKeyRing) = False Then
+                    Directory.CreateDirectory(strDefaultKeyRing)
                 End If
-                SetSubKeyValue(c_KeyRingSubKey, strKeyRing)
+                SetSubKeyValue(c_KeyRingSubKey, strDefaultKeyRing)
                 Return True
             End If
         Catch ex As Exception
@@ -529,12 +523,12 @@ Partial Public Class frmConfig
     ''' </summary>
     Private Function ConfigAutho() As Boolean
 
-        Dim frmComm As New frmPassword
+        Dim frmPswd As New frmPassword
         Dim blnAutho As Boolean = False
         Dim blnReWrite As Boolean = False
         Try
 
-            With frmComm
+            With frmPswd
                 .Text = "AutoCrypto_管理者認証"
                 .tbxPassword.Text = strConfigPassword
                 .ShowDialog()
@@ -584,12 +578,12 @@ Partial Public Class frmConfig
     ''' </summary>
     Private Function UserAutho() As Boolean
 
-        Dim frmComm As New frmPassword
+        Dim frmPswd As New frmPassword
         Dim blnAutho As Boolean = False
         Dim blnReWrite As Boolean = False
         Try
 
-            With frmComm
+            With frmPswd
                 .Text = "AutoCrypto_ユーザー認証"
                 .tbxPassword.Text = strConfigPassword
                 .ShowDialog()

@@ -169,7 +169,7 @@ Partial Public Class frmConfig
             ' items, the last one empty; e.g. "a" Cr "b" Cr "c" Cr splits into 4 elements. That
             ' extra element is why index c_ConfigCountItems exists in data written by
             ' GetConfigUnion.
-            Dim strTempArray() As String = strConfigData.Split(CType(ControlChars.Cr, Char))
+            Dim strTempArray() As String = strConfigData.Split(ControlChars.Cr)
             Dim intLoop As Integer = 0
             For intLoop = 0 To c_ConfigCountItems
                 ' On data with fewer items, GetValue throws and the catch returns False; slots
@@ -217,20 +217,18 @@ Partial Public Class frmConfig
                 Me.Close()
                 Exit Sub
             End If
-            Dim configConfiUnion As String = GetConfigUnion
-            Dim crypConfig As clsCrypto = crpCrypto
+            Dim strConfigUnion As String = GetConfigUnion
             ' The same key file and c_ConfigPswd are used in LoadConfig; changing either here
             ' makes the saved file unreadable there.
-            crypConfig.SaltIVFile = strKeyRing & System.IO.Path.DirectorySeparatorChar & c_ConfigKey
-            crypConfig.Password = c_ConfigPswd
-            If crypConfig.EncryptConfigData(configConfiUnion, strConfigFile) Then
+            crpCrypto.SaltIVFile = strKeyRing & System.IO.Path.DirectorySeparatorChar & c_ConfigKey
+            crpCrypto.Password = c_ConfigPswd
+            If crpCrypto.EncryptConfigData(strConfigUnion, strConfigFile) Then
                 If System.IO.File.Exists(strConfigFile) Then
                     ' SetAttr replaces the whole attribute set, so the file ends up with Hidden
                     ' only.
                     SetAttr(strConfigFile, FileAttribute.Hidden)
                 End If
             End If
-            crypConfig = Nothing
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "設定保存エラー")
         End Try
@@ -246,11 +244,9 @@ Partial Public Class frmConfig
                 ' message.
                 If System.IO.File.Exists(strKeyRing & System.IO.Path.DirectorySeparatorChar & c_ConfigKey) Then
                     Dim strConfigUnion As String
-                    Dim crypConfig As clsCrypto = crpCrypto
-                    crypConfig.SaltIVFile = strKeyRing & System.IO.Path.DirectorySeparatorChar & c_ConfigKey
-                    crypConfig.Password = c_ConfigPswd
-                    strConfigUnion = crypConfig.DecryptConfigData(strConfigFile)
-                    crypConfig = Nothing
+                    crpCrypto.SaltIVFile = strKeyRing & System.IO.Path.DirectorySeparatorChar & c_ConfigKey
+                    crpCrypto.Password = c_ConfigPswd
+                    strConfigUnion = crpCrypto.DecryptConfigData(strConfigFile)
                     ' The result is not checked; on failure DefineLoadConfigParam reads whatever
                     ' strConfigParam already holds.
                     Call DevideConfigData(strConfigUnion)
@@ -266,7 +262,7 @@ Partial Public Class frmConfig
                     cbxAuthoTimeSpan.Text = CStr(intAuthoTimeSpan)
                     ' Zero or a negative count shows nothing.
                     If intCountAuthoErr > 0 Then
-                        lblCountAuthoErr.Text = "現在: " & CStr(intCountAuthoErr) & " 回"
+                        lblCountAuthoErr.Text = "現在: " & intCountAuthoErr & " 回"
                     Else
                         lblCountAuthoErr.Text = ""
                     End If
@@ -328,8 +324,8 @@ Partial Public Class frmConfig
         Dim blnFolder As Boolean = False
         Try
             If e.Data.GetDataPresent(DataFormats.FileDrop) Then
-                Dim style As Integer
-                Dim strCurrentFolder As String
+                Dim intAction As Integer
+                Dim strDroppedPath As String
                 Dim strFilePath() As String = CType(e.Data.GetData(DataFormats.FileDrop), String())
                 Dim intCount As Integer = 0
                 For intCount = 0 To strFilePath.GetUpperBound(0)
@@ -348,24 +344,24 @@ Partial Public Class frmConfig
                 If blnFolder Then
                     ' OkCancel (1) Or AbortRetryIgnore (2) gives 3, the YesNoCancel button set, so
                     ' the result is compared with Yes and No below.
-                    style = CInt(MsgBox("フォルダ内のファイルを一括処理します。" & vbCrLf & vbCrLf & "処理を選択してください。" & vbCrLf & vbCrLf & "　　暗号化するとき　「は　い」" & vbCrLf & "　　復号化するとき　「いいえ」" & vbCrLf & "　　中止するとき「キャンセル」", MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.MsgBoxSetForeground, "フォルダ処理"))
-                    If style = MsgBoxResult.Yes Then
+                    intAction = MsgBox("フォルダ内のファイルを一括処理します。" & vbCrLf & vbCrLf & "処理を選択してください。" & vbCrLf & vbCrLf & "　　暗号化するとき　「は　い」" & vbCrLf & "　　復号化するとき　「いいえ」" & vbCrLf & "　　中止するとき「キャンセル」", MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.MsgBoxSetForeground, "フォルダ処理")
+                    If intAction = MsgBoxResult.Yes Then
                         If MsgBox("フォルダ内のファイルをすべて暗号化しますか？" & vbCrLf & vbCrLf & "処理方法の確認:" & vbCrLf & "　　鍵は自動選択されます。" & vbCrLf & "　　元のファイルは削除されます。" & vbCrLf & "　　暗号化したときに同じ名前のファイルがあったら別ファイルとします。" & vbCrLf & "　　暗号化されているファイルは処理しません。" & vbCrLf & vbCrLf & "フォルダ内のファイルが使用中でないことを確認して下さい。" & vbCrLf & "処理するファイルが多いと時間がかかることがあります。", MsgBoxStyle.OkCancel Or MsgBoxStyle.MsgBoxSetForeground, "一括暗号化確認") = MsgBoxResult.Ok Then
                             ' This code is not a MsgBoxResult, since Ok is 1, Yes is 6 and No is
                             ' 7.
-                            style = 0
+                            intAction = 0
                         Else
                             Exit Sub
                         End If
-                    ElseIf style = MsgBoxResult.No Then
+                    ElseIf intAction = MsgBoxResult.No Then
                         '復号化
                         If DecryptUserAutho() = False Then
                             Exit Sub
                         End If
-                        style = CInt(MsgBox("重要事項：" & vbCrLf & vbCrLf & "処理を実行する前に、このフォルダのバックアップを作成しておく事を強く推奨します。" & vbCrLf & vbCrLf & "処理を実行してよろしいですか？", MsgBoxStyle.OkCancel Or MsgBoxStyle.MsgBoxSetForeground, "バックアップの推奨"))
-                        If style = MsgBoxResult.Ok Then
+                        intAction = MsgBox("重要事項：" & vbCrLf & vbCrLf & "処理を実行する前に、このフォルダのバックアップを作成しておく事を強く推奨します。" & vbCrLf & vbCrLf & "処理を実行してよろしいですか？", MsgBoxStyle.OkCancel Or MsgBoxStyle.MsgBoxSetForeground, "バックアップの推奨")
+                        If intAction = MsgBoxResult.Ok Then
                             If MsgBox("フォルダ内のファイルをすべて復号化しますか？" & vbCrLf & vbCrLf & "処理方法の確認:" & vbCrLf & "　　鍵は自動選択されます。" & vbCrLf & "　　元の暗号化ファイルは削除されます。" & vbCrLf & "　　復号化したときに同じ名前のファイルがあったら別ファイルとします。" & vbCrLf & "　　暗号化されていないファイルは処理しません。" & vbCrLf & vbCrLf & "フォルダ内のファイルが使用中でないことを確認して下さい。" & vbCrLf & "処理するファイルが多いと時間がかかることがあります。", MsgBoxStyle.OkCancel Or MsgBoxStyle.MsgBoxSetForeground, "一括復号化確認") = MsgBoxResult.Ok Then
-                                style = 1
+                                intAction = 1
                             Else
                                 Exit Sub
                             End If
@@ -390,7 +386,7 @@ Partial Public Class frmConfig
                             Exit Sub
                         End If
                     End If
-                    style = 2
+                    intAction = 2
                 End If
                 '監視フォルダを一時停止
                 If intStartMode = 0 Then
@@ -404,31 +400,31 @@ Partial Public Class frmConfig
                         End If
                     End If
                 End If
-                ' style 0 is batch encryption, 1 is batch decryption and 2 is single files; every
-                ' other path has already left the Sub.
-                If style = 0 Then
+                ' intAction 0 is batch encryption, 1 is batch decryption and 2 is single files;
+                ' every other path has already left the Sub.
+                If intAction = 0 Then
                     For intCount = 0 To strFilePath.GetUpperBound(0)
-                        strCurrentFolder = strFilePath(intCount)
+                        strDroppedPath = strFilePath(intCount)
                         '一括暗号化
-                        If WatchFolderCheck(strCurrentFolder, False) Then
-                            If EncryptFilesInFolder(strCurrentFolder) Then
+                        If WatchFolderCheck(strDroppedPath, False) Then
+                            If EncryptFilesInFolder(strDroppedPath) Then
                             Else
-                                If MsgBox(strCurrentFolder & "フォルダで暗号化に失敗しました。処理を続行しますか？", MsgBoxStyle.YesNo Or MsgBoxStyle.MsgBoxSetForeground, Me.Text) = MsgBoxResult.No Then
+                                If MsgBox(strDroppedPath & "フォルダで暗号化に失敗しました。処理を続行しますか？", MsgBoxStyle.YesNo Or MsgBoxStyle.MsgBoxSetForeground, Me.Text) = MsgBoxResult.No Then
                                     Exit For
                                 End If
                             End If
                         Else
-                            MsgBox("このフォルダのファイルは暗号化できません。" & vbCrLf & strCurrentFolder, MsgBoxStyle.MsgBoxSetForeground, "暗号化対象外フォルダ")
+                            MsgBox("このフォルダのファイルは暗号化できません。" & vbCrLf & strDroppedPath, MsgBoxStyle.MsgBoxSetForeground, "暗号化対象外フォルダ")
                         End If
                     Next
-                ElseIf style = 1 Then
+                ElseIf intAction = 1 Then
                     '一括復号化
                     blnAutoDecReName = True
                     For intCount = 0 To strFilePath.GetUpperBound(0)
-                        strCurrentFolder = strFilePath(intCount)
-                        If DecryptFilesInFolder(strCurrentFolder, True) Then
+                        strDroppedPath = strFilePath(intCount)
+                        If DecryptFilesInFolder(strDroppedPath, True) Then
                         Else
-                            If MsgBox(strCurrentFolder & "フォルダで復号化に失敗しました。処理を続行しますか？", MsgBoxStyle.YesNo Or MsgBoxStyle.MsgBoxSetForeground, Me.Text) = MsgBoxResult.No Then
+                            If MsgBox(strDroppedPath & "フォルダで復号化に失敗しました。処理を続行しますか？", MsgBoxStyle.YesNo Or MsgBoxStyle.MsgBoxSetForeground, Me.Text) = MsgBoxResult.No Then
                                 Exit For
                             End If
                         End If
@@ -437,21 +433,21 @@ Partial Public Class frmConfig
                 Else
                     '選択されている鍵で処理する
                     For intCount = 0 To strFilePath.GetUpperBound(0)
-                        strCurrentFolder = strFilePath(intCount)
+                        strDroppedPath = strFilePath(intCount)
                         ' IsEncrypted decides the direction per file, so one drop can encrypt some
                         ' files and decrypt others.
-                        If AllowCrypt(strCurrentFolder) Then
-                            If IsEncrypted(strCurrentFolder) = False Then
+                        If AllowCrypt(strDroppedPath) Then
+                            If IsEncrypted(strDroppedPath) = False Then
                                 blnHoldSourceFile = MustHoldSource(True, False)
-                                If EncryptByUseKey(strCurrentFolder, blnHoldSourceFile) Then
+                                If EncryptByUseKey(strDroppedPath, blnHoldSourceFile) Then
                                 End If
                             Else
                                 blnHoldSourceFile = MustHoldSource(False, False)
                                 ' A result of 1 marks a failed decryption, which is retried only
                                 ' when blnRetry is on.
-                                If DecryptByUseKey(strCurrentFolder, blnHoldSourceFile) = 1 Then
+                                If DecryptByUseKey(strDroppedPath, blnHoldSourceFile) = 1 Then
                                     If blnRetry Then
-                                        RetryDecrypt(strCurrentFolder, blnHoldSourceFile)
+                                        RetryDecrypt(strDroppedPath, blnHoldSourceFile)
                                     End If
                                 End If
                             End If
@@ -482,26 +478,26 @@ Partial Public Class frmConfig
 
     Private Function EncryptFilesInFolder(ByVal strFolderPath As String) As Boolean
         Try
-            Dim strCurrentFolder As String
+            Dim strCurrentPath As String
             ' Files are handled before subfolders; an already encrypted file is skipped without a
             ' message.
-            For Each strCurrentFolder In System.IO.Directory.GetFiles(strFolderPath)
-                If IsEncrypted(strCurrentFolder) = False Then
+            For Each strCurrentPath In System.IO.Directory.GetFiles(strFolderPath)
+                If IsEncrypted(strCurrentPath) = False Then
                     'フォルダ内にあるファイルを暗号化する
-                    If System.IO.File.Exists(strCurrentFolder) Then
-                        If EncryptProc(strCurrentFolder, False, False) Then
+                    If System.IO.File.Exists(strCurrentPath) Then
+                        If EncryptProc(strCurrentPath, False, False) Then
                         Else
-                            If MsgBox(strCurrentFolder & "の暗号化に失敗しました。処理を続行しますか？", MsgBoxStyle.YesNo Or MsgBoxStyle.MsgBoxSetForeground, Me.Text) = MsgBoxResult.No Then
+                            If MsgBox(strCurrentPath & "の暗号化に失敗しました。処理を続行しますか？", MsgBoxStyle.YesNo Or MsgBoxStyle.MsgBoxSetForeground, Me.Text) = MsgBoxResult.No Then
                                 Return False
                             End If
                         End If
                     End If
                 End If
             Next
-            For Each strCurrentFolder In System.IO.Directory.GetDirectories(strFolderPath)
+            For Each strCurrentPath In System.IO.Directory.GetDirectories(strFolderPath)
                 'フォルダ内のフォルダ
                 ' A stop asked for inside a subfolder ends the whole folder too.
-                If EncryptFilesInFolder(strCurrentFolder) = False Then Return False
+                If EncryptFilesInFolder(strCurrentPath) = False Then Return False
             Next
             Return True
         Catch ex As Exception
@@ -512,7 +508,7 @@ Partial Public Class frmConfig
 
     Private Function DecryptFilesInFolder(ByVal strFolderPath As String, ByVal blnShowMsg As Boolean) As Boolean
         Try
-            Dim resFiles As Integer
+            Dim intResult As Integer
             Dim strCurrentFolder As String
             Dim strCurrentFile As String
             ' Only files that IsEncrypted accepts are touched; the rest are left as they are.
@@ -520,8 +516,8 @@ Partial Public Class frmConfig
                 'フォルダ内の暗号化ファイルの処理
                 If IsEncrypted(strCurrentFile) Then
                     If blnShowMsg Then
-                        resFiles = DecryptProc(strCurrentFile, False, False)
-                        If resFiles = 1 Then
+                        intResult = DecryptProc(strCurrentFile, False, False)
+                        If intResult = 1 Then
                             '失敗
                             If blnRetry Then
                                 'Retryが有効だったら
@@ -537,7 +533,7 @@ Partial Public Class frmConfig
                                     Return False
                                 End If
                             End If
-                        ElseIf resFiles = 2 Then
+                        ElseIf intResult = 2 Then
                             '中止・キャンセル
                             If MsgBox(strCurrentFile & "の復号化を中止しました。処理を続行しますか？", MsgBoxStyle.YesNo Or MsgBoxStyle.MsgBoxSetForeground, Me.Text) = MsgBoxResult.No Then
                                 Return False
@@ -547,7 +543,7 @@ Partial Public Class frmConfig
                         ' Without messages, only files IsAutoDecryptableFile accepts are
                         ' decrypted, and the result is not checked.
                         If IsAutoDecryptableFile(strCurrentFile) Then
-                            resFiles = DecryptProcNoMsg(strCurrentFile, False, False)
+                            DecryptProcNoMsg(strCurrentFile, False, False)
                         End If
                     End If
                 End If
