@@ -25,6 +25,7 @@ Partial Class frmConfig
     Friend WithEvents mnuMain As System.Windows.Forms.MainMenu
     Friend WithEvents fswWatcherA As System.IO.FileSystemWatcher
     Friend WithEvents prsProcess As System.Diagnostics.Process
+    'ドライブ監視タイマー
     Friend WithEvents tmrDriveWatch As System.Windows.Forms.Timer
     Friend WithEvents btnDriveClear As System.Windows.Forms.Button
     Friend WithEvents btnWatchDrive As System.Windows.Forms.Button

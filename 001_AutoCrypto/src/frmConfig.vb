@@ -64,6 +64,7 @@ Partial Public Class frmConfig
 #End Region
 
 #Region "File Extension"
+    'ファイルの拡張子
     ''' <summary>
     ''' Also written literally inside UnReEncryptFileList, so the two must be changed together.
     ''' </summary>
@@ -102,6 +103,7 @@ Partial Public Class frmConfig
 #End Region
 
 #Region "Regstry Data"
+    'レジストリサブキー名
     Private Const c_SubKey As String = "Software\AutoCrypto"
     Private Const c_KeyRingSubKey As String = "ACKeyRing"
     Private Const c_ConfigFolderSubKey As String = "ConfigFolder"
@@ -114,18 +116,24 @@ Partial Public Class frmConfig
     Private Const c_TempWatchInstanceSubKey As String = "TempWatchInstance"
     Private Const c_UserFolderSubKey As String = "UserFolder"
 
+    'レジストリキー定数定義
     ''' <summary>
     ''' These names are separate entries used under c_SubKey. Renaming one means data already stored
     ''' under the old name is no longer found.
     ''' </summary>
     Private Const c_EncryptFilesSubKey As String = "EncryptFiles"
+    '暗号キュー
     Private Const c_EncryptQueueSubKey As String = "EncryptQueue"
+    '復号化キュー
     Private Const c_DecryptQueueSubKey As String = "DecryptQueue"
     Private Const c_LicenseSubKey As String = "License"
+    '使用中ファイル
     Private Const c_LockedFilesSubKey As String = "LockedFiles"
     Private Const c_OpenQueueSubKey As String = "OpenQueue"
     Private Const c_TransposeQueueSubKey As String = "TransposeQueue"
+    '復号化した暗号化ファイル
     Private Const c_DecryptFilesSubKey As String = "DecryptFiles"
+    '処理中ファイル
     Private Const c_ProcessFilesSubKey As String = "ProcessFiles"
 #End Region
 
@@ -145,16 +153,23 @@ Partial Public Class frmConfig
 #End Region
 
 #Region " [クラス変数定義部] "
+    'アプリケーション情報格納変数定義
+    '自動起動を行うか
+    'スタートアップ起動の場合1,自動起動の場合2が入る。
+
     Public strCurrentDirectory As String
     Public strAppUser As String
     ''' <summary>
     ''' These three start as empty strings rather than Nothing. Length or Trim on them cannot throw
     ''' before they are assigned. strCurrentDirectory and strAppUser above start as Nothing.
     ''' </summary>
-    Public strUserFolder As String = ""
+    Public strUserFolder As String = ""    'ユーザフォルダパス
     Public strConfigFolder As String = ""
-    Public strKeyRing As String = ""
+    Public strKeyRing As String = ""    'パスワード鍵リング(鍵フォルダパス)
     Public intPreparationStatus As Integer
+    'ランチから指定されるモード
+    '0:AutoCryptoを開く
+    '1:レジストリへの書き込み終了
     Public intStartMode As Integer = 0
     Public strFilePathForDecryptOpen As String
     ''' <summary>
@@ -162,10 +177,14 @@ Partial Public Class frmConfig
     ''' </summary>
     Private bytKey() As Byte
     Private bytIV() As Byte
+    'パスワード
     Private strPassword As String
     Private strPasswordCheck As String
+    'class_cryptoクラス参照
     Private crpCrypto As clsCrypto
+    '鍵・IVファイル名
     Private strCurrentKeyFile As String
+    '鍵・IVファイルのパス
     Private strCurrentKeyPath As String
     Private strRijndaelSaltIVFile As String
     Private strConfigFile As String
@@ -182,9 +201,11 @@ Partial Public Class frmConfig
     ''' intCountDriveWatchSleep starts at 10. Changing one leaves the others as they are.
     ''' </summary>
     Private intWatchSleepTime As Integer = 60
+    '復号化したファイルをすぐに暗号化しないように待つ秒数
     Private intWaitTimeAfterDecryptFile As Integer = 4
     Private strWatchFilePath As String = ""
     Private strPlaneFilePath As String
+    '復号化した暗号化ファイルのパス
     Private strEncryptedSourcePath As String
     Private blnConfigChanged As Boolean = False
     ''' <summary>
@@ -192,6 +213,7 @@ Partial Public Class frmConfig
     ''' </summary>
     Private intCountDriveWatchSleep As Integer = 10
     Private intCountSleep As Integer = 0
+    '監視中のファイルがFSW中にあるか
     Private blnFileInFSW As Boolean = False
     Private intAuthoErrAllowance As Integer = 10
     Private intCountAuthoErr As Integer = 0
@@ -235,13 +257,16 @@ Partial Public Class frmConfig
     ''' </summary>
     Private strIchitaroExtension As String = ".jtd"
     Private strIchitaroBackUpExtension As String = ".$td"
+    '全てのファイルに対して使用する鍵ファイルを設定するか
     Private blnUseKeyFile As Boolean = True
     Private blnHoldSourceFile As Boolean = False
+    '一時停止するか
     Private blnPause As Boolean = False
     Private strConfigUser As String
     Private strWatchFolder As String = ""
     Private strWatchDrive As String = ""
     Private strDecryptFolder As String = ""
+    'タイマードライブウォッチをバイパスするか
     Private blnTimerWatch As Boolean = False
 
 
@@ -249,10 +274,11 @@ Partial Public Class frmConfig
     ''' <summary>
     ''' Initial values for the settings. They stand until the fields are assigned elsewhere.
     ''' </summary>
-    Private strDefaultKey As String = ""
+    Private strDefaultKey As String = ""    'デフォルトの鍵ファイル名
     Private strAutoCryptFileData As String
     Private strAutoCryptKeyData As String = ""
     Private strConfigPassword As String
+    '鍵ファイル一覧データ
     Private strKeyFileData As String
     Private strPasswordData As String
     Private strPubKeyNameData As String
@@ -273,6 +299,7 @@ Partial Public Class frmConfig
     Private blnHoldSourcePswdDec As Boolean = True
     Private blnRetry As Boolean = True
     Private blnAuthoErrAllowance As Boolean = False
+    '一時的に使用する鍵ファイル名
     Private strTempUseKey As String = ""
     Private strUserPassword As String
     Private blnEscapeUserCheck As Boolean = False
