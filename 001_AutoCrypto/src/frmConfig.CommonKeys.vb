@@ -8,12 +8,6 @@ Imports System.Xml.Serialization
 Partial Public Class frmConfig
     Inherits System.Windows.Forms.Form
 
-#Region " 鍵操作変数 "
-
-    'クラス変数宣言
-
-#End Region
-
     '公開鍵を再作成するか否か 2014年7月31日
     Private Sub chkRemakePubkey_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkRemakePubkey.CheckedChanged
         Try
@@ -38,29 +32,29 @@ Partial Public Class frmConfig
     '通常使用しない鍵作成 2014年6月28日 ←'RSA公開鍵方式'導入以前のメソッド
     'Usage:パスワードを入力させる->鍵(.dat形式)を作る
     Private Function CreateKey(ByVal strKeyFile As String, ByVal strPublicKeyContainer As String) As Boolean
-        Dim frmPassword As New frmPassword
+        Dim frmPswd As New frmPassword
         Try
-            frmPassword.Text = "AutoCrypto_鍵作成"
-            frmPassword.ShowDialog()
-            strPasswordCheck = frmPassword.tbxPasswordCheck.Text
+            frmPswd.Text = "AutoCrypto_鍵作成"
+            frmPswd.ShowDialog()
+            strPasswordCheck = frmPswd.tbxPasswordCheck.Text
             ' The password is read from the dialog before it is disposed.
-            frmPassword.Dispose()
+            frmPswd.Dispose()
             If strPasswordCheck <> "" Then
                 'ソルト,IV入りの鍵作成
                 strCurrentKeyPath = strKeyRing & System.IO.Path.DirectorySeparatorChar & strKeyFile
                 If crpCrypto.CreateSaltIVFile(strCurrentKeyPath) Then
-                    MsgBox("鍵を作成しました。", 64, "AutoCrypto")
+                    MsgBox("鍵を作成しました。", MsgBoxStyle.Information, "AutoCrypto")
                     Return True
                 Else
-                    MsgBox("鍵を作成できませんでした。", 64, "AutoCrypto")
+                    MsgBox("鍵を作成できませんでした。", MsgBoxStyle.Information, "AutoCrypto")
                     Return False
                 End If
             Else
-                MsgBox("鍵パスワードが正しくセットできなかったため、鍵を作成できませんでした。", 64, "AutoCrypto")
+                MsgBox("鍵パスワードが正しくセットできなかったため、鍵を作成できませんでした。", MsgBoxStyle.Information, "AutoCrypto")
                 Return False
             End If
         Catch ex As Exception
-            MsgBox(ex.Message, 16, "鍵作成エラー")
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "鍵作成エラー")
         End Try
     End Function
 
@@ -72,18 +66,18 @@ Partial Public Class frmConfig
             If strPasswordCheck <> "" Then
                 strCurrentKeyPath = strKeyRing & System.IO.Path.DirectorySeparatorChar & strKeyFile
                 If crpCrypto.CreateSaltIVFile(strCurrentKeyPath) Then
-                    If blnShowMsg Then MsgBox("鍵を作成しました。", 64, "AutoCrypto")
+                    If blnShowMsg Then MsgBox("鍵を作成しました。", MsgBoxStyle.Information, "AutoCrypto")
                     Return True
                 Else
-                    MsgBox("鍵を作成できませんでした。", 64, "AutoCrypto")
+                    MsgBox("鍵を作成できませんでした。", MsgBoxStyle.Information, "AutoCrypto")
                     Return False
                 End If
             Else
-                MsgBox("鍵パスワードが正しくセットできなかったため、鍵を作成できませんでした。", 64, "AutoCrypto")
+                MsgBox("鍵パスワードが正しくセットできなかったため、鍵を作成できませんでした。", MsgBoxStyle.Information, "AutoCrypto")
                 Return False
             End If
         Catch ex As Exception
-            MsgBox(ex.Message, 16, "鍵自動作成エラー")
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "鍵自動作成エラー")
         End Try
     End Function
 
@@ -105,7 +99,7 @@ Partial Public Class frmConfig
                     ' already registered.
                     If GetProperPassword(strKeyFile) <> "" Then MsgBox(strKeyFile & "は登録されています。") : Exit Sub
                 Else
-                    MsgBox("鍵の名前を入力して下さい", 16, Me.Text) : Exit Sub
+                    MsgBox("鍵の名前を入力して下さい", MsgBoxStyle.Critical, Me.Text) : Exit Sub
                 End If
                 '┌─────────────────────────────────┐
                 '│　作成する鍵毎のパスワード　　　                    │
@@ -144,7 +138,7 @@ Partial Public Class frmConfig
             End If
 
         Catch ex As Exception
-            MsgBox(ex.Message, 16, Me.Text)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, Me.Text)
         End Try
     End Sub
 
@@ -212,24 +206,18 @@ Partial Public Class frmConfig
     '自動処理登録されている鍵か否か
     Private Function IsAutoCryptKeyFile(ByVal strKeyFile As String) As Boolean
         Try
-            ' This local strKeyRing hides the key-folder field of the same name inside this
-            ' function.
-            Dim strKeyRing As String = strAutoCryptKeyData
-            Dim arrChar() As Char = {","c}
             ' An empty setting splits into a single empty entry, so then only an empty name
             ' matches.
-            Dim arrKey() As String = strKeyRing.Split(arrChar)
-            Dim intLimit As Integer = arrKey.Length
-            Dim intPointer As Integer = 0
-            For intPointer = 0 To intLimit - 1
-                If strKeyFile = CStr(arrKey.GetValue(intPointer)) Then
+            Dim arrKey() As String = strAutoCryptKeyData.Split(","c)
+            For intPointer As Integer = 0 To arrKey.Length - 1
+                If strKeyFile = arrKey(intPointer) Then
                     Return True
                 End If
             Next
             Return False
         Catch ex As Exception
             ' After the message the function ends without Return, so it yields False.
-            MsgBox(ex.Message, 16, "自動処理登録鍵認識エラー")
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "自動処理登録鍵認識エラー")
         End Try
     End Function
 
@@ -244,7 +232,7 @@ Partial Public Class frmConfig
                 End If
             Next
         Catch ex As Exception
-            MsgBox(ex.Message, 16, Me.Text)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, Me.Text)
         End Try
     End Sub
 
@@ -258,7 +246,7 @@ Partial Public Class frmConfig
                 End If
             Next
         Catch ex As Exception
-            MsgBox(ex.Message, 16, Me.Text)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, Me.Text)
         End Try
     End Sub
 
@@ -284,14 +272,14 @@ Partial Public Class frmConfig
     End Sub
 
     Private Function GetPasswordFromDialog() As String
-        Dim frmPassword As New frmPassword
+        Dim frmPswd As New frmPassword
         Try
-            frmPassword.Text = "AutoCrypto_鍵インポート"
-            frmPassword.ShowDialog()
-            Dim strPassword As String = frmPassword.tbxPasswordCheck.Text
+            frmPswd.Text = "AutoCrypto_鍵インポート"
+            frmPswd.ShowDialog()
+            Dim strPassword As String = frmPswd.tbxPasswordCheck.Text
             ' The text box is read before Dispose, and the dialog is disposed only on the normal
             ' path.
-            frmPassword.Dispose()
+            frmPswd.Dispose()
             Return strPassword
         Catch ex As Exception
             Return ""
@@ -304,9 +292,7 @@ Partial Public Class frmConfig
         Try
             Dim result As DialogResult  '　OpenFileDialogの結果(OKかキャンセル)
             Dim strImportKeyPath, strFileName As String 'インポートする鍵ファイルのパス、ファイル名
-            ' This local strCurrentKeyPath hides the field of the same name, so paths set here do
-            ' not reach the rest of the form.
-            Dim strCurrentKeyPath As String = strKeyRing
+            Dim strTargetKeyPath As String = strKeyRing
             With odlgKeyFiles
                 .Filter = "Data Format (*.dat)|*.dat"
                 .FilterIndex = 1
@@ -314,10 +300,10 @@ Partial Public Class frmConfig
                 result = .ShowDialog()
                 '選択されたファイルの取得
                 If .FileName <> "" Then
-                    If result = vbOK Then
+                    If result = DialogResult.OK Then
                         strImportKeyPath = .FileName
                         strFileName = System.IO.Path.GetFileName(strImportKeyPath)
-                        strCurrentKeyPath = strKeyRing & System.IO.Path.DirectorySeparatorChar & strFileName
+                        strTargetKeyPath = strKeyRing & System.IO.Path.DirectorySeparatorChar & strFileName
                         If strFileName = c_ConfigKey Then MsgBox("設定キーと同じ名前の鍵はインポートできません。") : Return False
                         'インポートする鍵と同じ名前の鍵が登録されているときはインポート中止
                         If GetProperPassword(strFileName) <> "" Then MsgBox(strFileName & "は登録済みです。" & vbNewLine & "インポートする鍵の名前を変えれば登録できます。") : Return False
@@ -332,13 +318,13 @@ Partial Public Class frmConfig
                             If Strings.Len(strPassword) = 8 Then
                                 ' The copy is skipped when the chosen file is already the one in
                                 ' the key folder.
-                                If strImportKeyPath <> strCurrentKeyPath Then FileCopy(strImportKeyPath, strCurrentKeyPath)
+                                If strImportKeyPath <> strTargetKeyPath Then FileCopy(strImportKeyPath, strTargetKeyPath)
                             Else
                                 strPassword = ""
                             End If
                         ElseIf intResult = 1 Then
                             'インポートする鍵が鍵ホルダ内にある場合はインポート中止
-                            If strImportKeyPath = strCurrentKeyPath Then MsgBox("インポートする鍵は鍵ホルダ内にあり、暗号化されています。" & vbNewLine &
+                            If strImportKeyPath = strTargetKeyPath Then MsgBox("インポートする鍵は鍵ホルダ内にあり、暗号化されています。" & vbNewLine &
                                                                               "暗号化されている鍵をインポートするときは、" & vbNewLine &
                                                                               "鍵ホルダの外に移してから実行して下さい。") : Return False
                             'パスワード抽出
@@ -356,8 +342,8 @@ Partial Public Class frmConfig
                                 End If
                             End If
                             'ソルト,IV入りの鍵を復号化しつつインポート
-                            If crpCrypto.ImportEncSaltIVFile(strImportKeyPath, strCurrentKeyPath, strContainerName) Then
-                                If Not File.Exists(strCurrentKeyPath) Then
+                            If crpCrypto.ImportEncSaltIVFile(strImportKeyPath, strTargetKeyPath, strContainerName) Then
+                                If Not File.Exists(strTargetKeyPath) Then
                                     MsgBox("鍵のインポートに失敗しました。" & vbNewLine &
                                             "失敗が続く場合は、鍵がこわれている可能性があります。",
                                          vbOKOnly, "鍵インポート失敗")
@@ -374,7 +360,7 @@ Partial Public Class frmConfig
                         ' happens if the file ended up in the key folder with its password. A key
                         ' already in the folder whose password entry was cancelled or mistyped is
                         ' not registered.
-                        If Not File.Exists(strCurrentKeyPath) OrElse strPassword = "" Then
+                        If Not File.Exists(strTargetKeyPath) OrElse strPassword = "" Then
                             MsgBox("鍵のインポートに失敗しました。" & vbNewLine &
                             "失敗が続く場合は、鍵がこわれている可能性があります。",
                          vbOKOnly, "鍵インポート失敗")
@@ -410,7 +396,7 @@ Partial Public Class frmConfig
     Private Function CopyKeyRing(ByVal strSourcePath As String, _
                                      ByVal strTargetPath As String, _
                                      ByVal blnKeepSource As Boolean) As Boolean
-        Dim blnContinueOrExit As Boolean = False  ' コピー先が既にある場合にコピーを続けるか否か
+        Dim blnCancelCopy As Boolean = False  ' コピー先が既にある場合にコピーを続けるか否か
         Dim blnImportable As Boolean  ' ファイルがコピー対象ならtrue
         Try
             Dim strFileFullName, strFileName, strCopyTarget As String
@@ -434,9 +420,9 @@ Partial Public Class frmConfig
                         If File.Exists(strCopyTarget) Then
                             ' Once Cancel is chosen the flag is never reset, so this file and
                             ' every later file in the folder are skipped.
-                            If MsgBox(strFileName & "はコピー先にあります。上書きしますか？", vbOKCancel, "鍵コピー") = MsgBoxResult.Cancel Then blnContinueOrExit = True
+                            If MsgBox(strFileName & "はコピー先にあります。上書きしますか？", vbOKCancel, "鍵コピー") = MsgBoxResult.Cancel Then blnCancelCopy = True
                         End If
-                        If Not blnContinueOrExit Then
+                        If Not blnCancelCopy Then
                             FileCopy(strFileFullName, strCopyTarget)
                             ' When moving, the source is deleted only after the copy is confirmed
                             ' at the target.
@@ -481,9 +467,9 @@ Partial Public Class frmConfig
             Else
                 If MsgBox("選択した鍵の登録を解除しますか?" & vbNewLine & vbNewLine &
                             "登録解除しても鍵は鍵ホルダに残ります。", vbYesNo, Me.Text) = MsgBoxResult.Yes Then
-                    Dim strDeleteKeyName, strDeleteKeyPassword As String
-                    strDeleteKeyName = ""
-                    strDeleteKeyPassword = ""
+                    Dim strRemainingKeyNames, strRemainingPasswords As String
+                    strRemainingKeyNames = ""
+                    strRemainingPasswords = ""
                     With lstKeyList.Items
                         For Each item As ListViewItem In lstKeyList.SelectedItems
                             If item.Text = strDefaultKey Then
@@ -499,25 +485,25 @@ Partial Public Class frmConfig
                     End With
                     With lstKeyList.Items
                         If .Count = 0 Then
-                            strDeleteKeyName = ""
-                            strDeleteKeyPassword = ""
+                            strRemainingKeyNames = ""
+                            strRemainingPasswords = ""
                         Else
                             For Each item As ListViewItem In lstKeyList.Items
-                                strDeleteKeyName = strDeleteKeyName & item.Text & ","
+                                strRemainingKeyNames = strRemainingKeyNames & item.Text & ","
                                 ' These lookups run while strKeyFileData and strPasswordData still
                                 ' hold the ring from before the removal. The reassignment comes
                                 ' only after the loop.
-                                strDeleteKeyPassword = strDeleteKeyPassword & GetProperPassword(item.Text) & ","
+                                strRemainingPasswords = strRemainingPasswords & GetProperPassword(item.Text) & ","
                             Next
                             ' This drops the trailing comma, so "a.dat,b.dat," becomes
                             ' "a.dat,b.dat".
-                            strDeleteKeyName = Mid(strDeleteKeyName, 1, Len(strDeleteKeyName) - 1)
-                            strDeleteKeyPassword = Mid(strDeleteKeyPassword, 1, Len(strDeleteKeyPassword) - 1)
+                            strRemainingKeyNames = Mid(strRemainingKeyNames, 1, Len(strRemainingKeyNames) - 1)
+                            strRemainingPasswords = Mid(strRemainingPasswords, 1, Len(strRemainingPasswords) - 1)
                         End If
                     End With
                     '登録解除後のキーファイル記録
-                    strKeyFileData = strDeleteKeyName
-                    strPasswordData = strDeleteKeyPassword
+                    strKeyFileData = strRemainingKeyNames
+                    strPasswordData = strRemainingPasswords
                     ' The combo boxes are cleared and then rebuilt from the remaining ring. With
                     ' an empty ring they stay empty.
                     cbxDefaultKey.Items.Clear()
@@ -533,7 +519,7 @@ Partial Public Class frmConfig
                 End If
             End If
         Catch ex As Exception
-            MsgBox(ex.Message, 16, "共通鍵登録解除エラー")
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "共通鍵登録解除エラー")
         End Try
     End Sub
 

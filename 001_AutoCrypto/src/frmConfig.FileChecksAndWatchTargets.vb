@@ -3,10 +3,6 @@ Imports System.Threading
 Partial Public Class frmConfig
     Inherits System.Windows.Forms.Form
 
-#Region "宣言部"
-
-#End Region
-
     ''' <summary>
     ''' Exceptions are swallowed, and the process is terminated only while blnWaitForExitProcess is
     ''' set.
@@ -27,24 +23,24 @@ Partial Public Class frmConfig
     Private Function GetWindowTitle(ByVal strFilePath As String) As String
         Try
             Dim strFileName As String
-            Dim strFileRelaName As String
+            Dim strRelatedExeName As String
             Dim intFileRelaProcessCount As Integer
-            Dim prsFileRelos() As System.Diagnostics.Process
+            Dim prsRelated() As System.Diagnostics.Process
             Dim intNo As Integer = 0
-            Dim strwtTitle As String
+            Dim strWindowTitle As String
 
-            strFileRelaName = GetFileRelatedExeName(strFilePath)
-            intFileRelaProcessCount = CountProcessModule(strFileRelaName)
+            strRelatedExeName = GetFileRelatedExeName(strFilePath)
+            intFileRelaProcessCount = CountProcessModule(strRelatedExeName)
             strFileName = GetFileNameByFullPath(strFilePath)
 
             If intFileRelaProcessCount > 0 Then
-                prsFileRelos = System.Diagnostics.Process.GetProcessesByName(strFileRelaName)
+                prsRelated = System.Diagnostics.Process.GetProcessesByName(strRelatedExeName)
 
                 For intNo = 0 To intFileRelaProcessCount - 1
 
-                    strwtTitle = prsFileRelos(intNo).MainWindowTitle
-                    If InStr(strwtTitle, strFileName, CompareMethod.Binary) > 0 Then
-                        Return strwtTitle
+                    strWindowTitle = prsRelated(intNo).MainWindowTitle
+                    If InStr(strWindowTitle, strFileName, CompareMethod.Binary) > 0 Then
+                        Return strWindowTitle
                     End If
                 Next
                 Return ""
@@ -129,7 +125,7 @@ Partial Public Class frmConfig
 
     ''' <summary>
     ''' Keys and passwords are parallel comma-separated lists. The password at the index of the
-    ''' first equal key is returned. A password list shorter than the key list makes GetValue throw,
+    ''' first equal key is returned. A password list shorter than the key list makes indexing throw,
     ''' which shows the message and returns "".
     ''' </summary>
     Private Function GetProperPassword(ByVal strKey As String) As String
@@ -137,23 +133,18 @@ Partial Public Class frmConfig
         Try
             Dim strKeyDatas() As String
             Dim strPswdDatas() As String
-            Dim strKeyDataList As String
-            Dim strPswdDataList As String
             Dim intKeyCount As Integer
             Dim intNo As Integer
 
-            strKeyDataList = strKeyFileData
-            strKeyDatas = Split(strKeyDataList, ",")
+            strKeyDatas = Split(strKeyFileData, ",")
 
-            strPswdDataList = strPasswordData
-            strPswdDatas = Split(strPswdDataList, ",")
+            strPswdDatas = Split(strPasswordData, ",")
 
             intKeyCount = strKeyDatas.Length()
 
-            intNo = 0
             For intNo = 0 To intKeyCount - 1
-                If strKey = CStr(strKeyDatas.GetValue(intNo)) Then
-                    Return CStr(strPswdDatas.GetValue(intNo))
+                If strKey = strKeyDatas(intNo) Then
+                    Return strPswdDatas(intNo)
                 End If
             Next
 
@@ -186,7 +177,7 @@ Partial Public Class frmConfig
     ''' source not ending in ".cry" is encrypted.
     ''' </summary>
     Private Function SwapFiles(ByVal strSourcePath As String, ByVal strTempPath As String, ByVal blnHoldSource As Boolean, UseFileAccessWait As Boolean) As Boolean
-        Dim blnSuccess = True
+        Dim blnSuccess As Boolean = True
         Try
             Dim strTargetPath As String
             Dim strTransposedFilePath As String
@@ -257,10 +248,8 @@ Partial Public Class frmConfig
                             DeleteSetting("AutoCrypto", c_DecryptFilesSubKey, strPlaneFilePath)
                         End If
                         strPlaneFilePath = strTargetPath
-                        Dim intSpanDate As Date
-                        intSpanDate = Now()
-                        intSpanDate = intSpanDate.AddDays(30)
-                        SaveSetting("AutoCrypto", c_DecryptFilesSubKey, strPlaneFilePath, CStr(intSpanDate))
+                        Dim dtmExpiry As Date = Now.AddDays(30)
+                        SaveSetting("AutoCrypto", c_DecryptFilesSubKey, strPlaneFilePath, CStr(dtmExpiry))
                     End If
                 End If
 
@@ -290,22 +279,20 @@ Partial Public Class frmConfig
     End Function
 
     ''' <summary>
-    ''' The parameter strPlaneFilePath hides the form field of the same name, so nothing here
-    ''' changes the field that SwapFiles reads. Returns True only when the plaintext file was
-    ''' deleted. Returns False when the plaintext was already gone, when the overwrite failed, or on
-    ''' any exception.
+    ''' Returns True only when the plaintext file was deleted. Returns False when the plaintext was
+    ''' already gone, when the overwrite failed, or on any exception.
     ''' </summary>
-    Private Function CryptDeleteProc(ByVal strPlaneFilePath As String, UseFileAccessWait As Boolean) As Boolean
+    Private Function CryptDeleteProc(ByVal strFilePath As String, UseFileAccessWait As Boolean) As Boolean
 
         Try
             Dim strTransposedFilePath As String
             Dim strCryptedFilePath As String
 
-            strTransposedFilePath = GetFilePathTranspose(strPlaneFilePath)
+            strTransposedFilePath = GetFilePathTranspose(strFilePath)
             If Not strTransposedFilePath = "" Then
                 strCryptedFilePath = strTransposedFilePath
             Else
-                strCryptedFilePath = strPlaneFilePath + c_DefaultExtension
+                strCryptedFilePath = strFilePath + c_DefaultExtension
             End If
 
             ' When the encrypted copy exists, its bytes are copied over the plaintext first, so
@@ -313,11 +300,11 @@ Partial Public Class frmConfig
             ' plaintext is deleted without that overwrite.
             If System.IO.File.Exists(strCryptedFilePath) = True Then    '暗号化ファイル存在時
                 If UseFileAccessWait Then
-                    WaitForExclusiveAccess(strPlaneFilePath)
+                    WaitForExclusiveAccess(strFilePath)
                 End If
-                If FileOverwright(strCryptedFilePath, strPlaneFilePath) Then
-                    If System.IO.Path.GetExtension(strPlaneFilePath) = strIchitaroExtension Then
-                        DeleteIchitaroBackUpFile(strPlaneFilePath, strCryptedFilePath)
+                If FileOverwright(strCryptedFilePath, strFilePath) Then
+                    If System.IO.Path.GetExtension(strFilePath) = strIchitaroExtension Then
+                        DeleteIchitaroBackUpFile(strFilePath, strCryptedFilePath)
                     End If
                     CryptDeleteProc = True
                 Else
@@ -326,10 +313,10 @@ Partial Public Class frmConfig
                 End If
             End If
 
-            If System.IO.File.Exists(strPlaneFilePath) = True Then
-                System.IO.File.Delete(strPlaneFilePath)
+            If System.IO.File.Exists(strFilePath) = True Then
+                System.IO.File.Delete(strFilePath)
                 If Not strTransposedFilePath = "" Then
-                    DeleteSetting("AutoCrypto", c_TransposeQueueSubKey, strPlaneFilePath)
+                    DeleteSetting("AutoCrypto", c_TransposeQueueSubKey, strFilePath)
                 End If
                 Return True   '平文・暗号化両ファイル削除
             Else
@@ -438,9 +425,7 @@ Partial Public Class frmConfig
     End Function
 
     Private Function ExistEncryptedFile(ByVal strOriginalFile As String) As Boolean
-        Dim strCryptedFile As String
-        strCryptedFile = strOriginalFile + c_DefaultExtension
-        If System.IO.File.Exists(strCryptedFile) Then
+        If System.IO.File.Exists(strOriginalFile + c_DefaultExtension) Then
             Return True
         End If
         Return False
@@ -450,9 +435,7 @@ Partial Public Class frmConfig
     ''' Strips exactly four characters, the length of ".cry", e.g. "a.txt.cry" gives "a.txt".
     ''' </summary>
     Private Function ExistDecryptedFile(ByVal strOriginalFile As String) As Boolean
-        Dim strDecryptedFile As String
-        strDecryptedFile = Mid(strOriginalFile, 1, Len(strOriginalFile) - 4)
-        If System.IO.File.Exists(strDecryptedFile) Then
+        If System.IO.File.Exists(Mid(strOriginalFile, 1, Len(strOriginalFile) - 4)) Then
             Return True
         End If
         Return False
@@ -560,18 +543,18 @@ Partial Public Class frmConfig
             If strStringCompare = "" Then
                 Return False
             End If
-            Dim strMidLong As String
-            Dim strMidShort As String
+            Dim strLonger As String
+            Dim strShorter As String
 
             If Len(strString) < Len(strStringCompare) Then
-                strMidShort = strString
-                strMidLong = strStringCompare
+                strShorter = strString
+                strLonger = strStringCompare
             Else
-                strMidShort = strStringCompare
-                strMidLong = strString
+                strShorter = strStringCompare
+                strLonger = strString
             End If
 
-            If InStr(strMidLong, strMidShort, CompareMethod.Binary) > 0 Then
+            If InStr(strLonger, strShorter, CompareMethod.Binary) > 0 Then
                 Return True
             Else
                 Return False
@@ -591,24 +574,21 @@ Partial Public Class frmConfig
             If strStringCompare = "" Then
                 Return False
             End If
-            Dim strMidLong As String
-            Dim intMidLongLen As Integer
-            Dim strMidShort As String
-            Dim intMidShortLen As Integer
+            Dim strLonger As String
+            Dim strShorter As String
+            Dim intShorterLen As Integer
 
             If Len(strString) < Len(strStringCompare) Then
-                strMidShort = strString
-                intMidShortLen = Len(strString)
-                strMidLong = strStringCompare
-                intMidLongLen = Len(strStringCompare)
+                strShorter = strString
+                intShorterLen = Len(strString)
+                strLonger = strStringCompare
             Else
-                strMidShort = strStringCompare
-                intMidShortLen = Len(strStringCompare)
-                strMidLong = strString
-                intMidLongLen = Len(strString)
+                strShorter = strStringCompare
+                intShorterLen = Len(strStringCompare)
+                strLonger = strString
             End If
 
-            If Mid(strMidLong, 1, intMidShortLen) = strMidShort Then
+            If Mid(strLonger, 1, intShorterLen) = strShorter Then
                 Return True
             Else
                 Return False
@@ -620,14 +600,13 @@ Partial Public Class frmConfig
     End Function
 
     ''' <summary>
-    ''' Returns True when the path may be watched. Here blnWatchDeny True means allowed, and False
-    ''' shows the reason and rejects. blnWatchMsg only chooses the message wording. An exception
-    ''' returns False with no message.
+    ''' Returns True when the path may be watched. False shows the reason. blnWatchMsg only chooses
+    ''' the message wording. An exception returns False with no message.
     ''' </summary>
     Private Function WatchFolderCheck(ByVal strPath As String, ByVal blnWatchMsg As Boolean) As Boolean
         Try
             Dim strMesBefore As String
-            Dim blnWatchDeny As Boolean
+            Dim blnWatchAllow As Boolean
 
             Dim strProgFiles As String
             Dim strSystem As String
@@ -647,13 +626,13 @@ Partial Public Class frmConfig
 
             If strPath = strDiskRoot Then
                 strMesBefore = "Cドライブ全体"
-                blnWatchDeny = False
+                blnWatchAllow = False
             ElseIf strProgFiles <> "" AndAlso IsDupeString(strProgFiles, strPath) Then
                 strMesBefore = strProgFiles
-                blnWatchDeny = False
+                blnWatchAllow = False
             ElseIf Mid(strPath, 1, 2) = System.IO.Path.DirectorySeparatorChar & System.IO.Path.DirectorySeparatorChar Then
                 strMesBefore = "ネットワークコンピュータ"
-                blnWatchDeny = False
+                blnWatchAllow = False
             ElseIf strWindows <> "" AndAlso IsDupeString(strWindows, strPath) Then
 
                 Dim strDesktop As String
@@ -666,25 +645,25 @@ Partial Public Class frmConfig
 
                 ' These exceptions are reached only after the path has matched the Windows folder.
                 If InStr(strPath, strPrivateDocuments, CompareMethod.Binary) > 0 Then
-                    blnWatchDeny = True
+                    blnWatchAllow = True
                 ElseIf InStr(strPath, strDesktop, CompareMethod.Binary) > 0 Then
-                    blnWatchDeny = True
+                    blnWatchAllow = True
                 Else
                     strMesBefore = strWindows
-                    blnWatchDeny = False
+                    blnWatchAllow = False
                 End If
 
             ElseIf InStr(strConfigFolder, strPath, CompareMethod.Binary) > 0 Then
                 strMesBefore = "設定を保存するフォルダ"
-                blnWatchDeny = False
+                blnWatchAllow = False
             ElseIf InStr(strUserFolder, strPath, CompareMethod.Binary) > 0 Then
                 strMesBefore = "作業フォルダ"
-                blnWatchDeny = False
+                blnWatchAllow = False
             Else
-                blnWatchDeny = True
+                blnWatchAllow = True
             End If
 
-            If blnWatchDeny = False Then
+            If blnWatchAllow = False Then
                 If blnWatchMsg Then
                     strMesBefore = strMesBefore & "を監視することはできません"
                 Else
@@ -692,7 +671,7 @@ Partial Public Class frmConfig
                 End If
                 MsgBox(strMesBefore, MsgBoxStyle.OkOnly, Me.Text)
             End If
-            Return blnWatchDeny
+            Return blnWatchAllow
 
         Catch exc As Exception
         End Try

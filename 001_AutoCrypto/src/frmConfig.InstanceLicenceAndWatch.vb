@@ -81,12 +81,11 @@ Partial Public Class frmConfig
 
     Public Function CountCurrentProcess() As Integer
         Try
-            Dim cmr_FindProcess As System.Diagnostics.Process = System.Diagnostics.Process.GetCurrentProcess()
-            Dim aryFindProcess() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName(cmr_FindProcess.ProcessName)
+            Dim prsCurrent As System.Diagnostics.Process = System.Diagnostics.Process.GetCurrentProcess()
+            Dim aryFindProcess() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName(prsCurrent.ProcessName)
             ' UBound is the length minus one, so three matching processes give 2 + 1 = 3. The list
             ' includes this process, so the normal minimum is 1.
-            Dim intCount As Integer = UBound(aryFindProcess)
-            Return intCount + 1
+            Return UBound(aryFindProcess) + 1
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "既起動数取得エラー")
             ' On error this reports a single process, which lets GetInstanceCategory reclaim the
@@ -420,10 +419,10 @@ Partial Public Class frmConfig
                             SaveConfigALL()
                         End If
                         SetSubKeyValue(c_MainWatchFolderSubKey, strWatchFolder)
-                        Me.Text = "AutoCrypto_監視中"
+                        Me.Text = c_FormTitle & c_WatchingTitle
                     ElseIf intStartMode = 5 Then
                         SetSubKeyValue(c_TempWatchFolderSubKey, strWatchFolder)
-                        Me.Text = "AutoCrypto_一時監視中"
+                        Me.Text = c_FormTitle & c_AddWatchingTitle
                     Else
                         'ありえない
                         MsgBox("監視を追加できません")
@@ -486,7 +485,7 @@ Partial Public Class frmConfig
             chkTimerWatch.Enabled = True
             tmrDriveWatch.Enabled = False
             blnWatching = False
-            Me.Text = "AutoCrypto"
+            Me.Text = c_FormTitle
         Catch ex As Exception
         End Try
     End Sub
@@ -544,13 +543,13 @@ Partial Public Class frmConfig
     ''' </summary>
     Private Function IsDriveWatching() As Boolean
         Try
-            Dim s As String = ""
+            Dim strStoredDrive As String = ""
             If intStartMode = 0 Then
-                s = GetSubKeyValue(c_MainWatchDriveSubKey)
+                strStoredDrive = GetSubKeyValue(c_MainWatchDriveSubKey)
             ElseIf intStartMode = 5 Then
-                s = GetSubKeyValue(c_TempWatchDriveSubKey)
+                strStoredDrive = GetSubKeyValue(c_TempWatchDriveSubKey)
             End If
-            If s <> "" Then
+            If strStoredDrive <> "" Then
                 Return True
             Else
                 Return False

@@ -15,12 +15,12 @@ Partial Public Class frmConfig
             ' The timer stays off during the pass so ticks cannot start a second pass over the
             ' same queue. It is switched back on in both the normal and the exception path.
             tmrDriveWatch.Enabled = False
-            Dim aryConfigListResult(,) As String = GetAllSettings("AutoCrypto", c_DecryptQueueSubKey)
-            If Not aryConfigListResult Is Nothing Then
+            Dim aryDecryptQueue(,) As String = GetAllSettings("AutoCrypto", c_DecryptQueueSubKey)
+            If Not aryDecryptQueue Is Nothing Then
                 ' The settings are read into an array first, so deleting entries inside the loop
                 ' does not disturb the iteration.
-                For intCnt As Integer = 0 To UBound(aryConfigListResult, 1)
-                    Dim strTmpFullPath As String = aryConfigListResult(intCnt, 0)
+                For intCnt As Integer = 0 To UBound(aryDecryptQueue, 1)
+                    Dim strTmpFullPath As String = aryDecryptQueue(intCnt, 0)
                     If IsAutoDecryptableFile(strTmpFullPath) Then
                         ' An entry leaves the queue only when decryption returns 0 or the file no
                         ' longer exists. On a failure the entry stays for the next pass.
@@ -60,8 +60,8 @@ Partial Public Class frmConfig
                 Return True
             End If
             Return False
-        Catch exNcl As Exception
-            MsgBox(exNcl.Message, MsgBoxStyle.Critical, "ファイル復号化エラー")
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "ファイル復号化エラー")
             Return False
         End Try
     End Function
@@ -120,8 +120,8 @@ Partial Public Class frmConfig
                 blnResult = False
             End If
             Return blnResult
-        Catch exNcl As Exception
-            MsgBox(exNcl.Message, MsgBoxStyle.Critical, "ファイル起動エラー")
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "ファイル起動エラー")
             Return False
         End Try
     End Function
@@ -133,7 +133,7 @@ Partial Public Class frmConfig
             Else
                 Return False
             End If
-        Catch exNcl As Exception
+        Catch ex As Exception
             Return False
         End Try
     End Function
@@ -143,11 +143,10 @@ Partial Public Class frmConfig
         Try
             ' FindExecutable returns a value above 32 on success and 32 or less as an error code.
             If FindExecutable(strFileName, Nothing, stbExecutableName) > 32 Then
-                Dim strFileNameOnly As String = Path.GetFileNameWithoutExtension(stbExecutableName.ToString)
-                Return strFileNameOnly
+                Return Path.GetFileNameWithoutExtension(stbExecutableName.ToString)
             End If
             Return ""
-        Catch exNcl As Exception
+        Catch ex As Exception
             Return ""
         End Try
     End Function
@@ -209,10 +208,9 @@ Partial Public Class frmConfig
                 Dim proInfo As New ProcessStartInfo
                 '起動プログラム
                 Dim strExeNameFull As String = stbExecutableName.ToString
-                Dim intInstr As Int32 = InStr(strExeNameFull, "shimgvw")
                 ' When the associated program path contains shimgvw, the file is only decrypted
                 ' and left visible and untracked.
-                If intInstr > 0 Then
+                If InStr(strExeNameFull, "shimgvw") > 0 Then
 
                     SetAttr(strPlaneFilePath, FileAttribute.Normal)
 
@@ -222,9 +220,8 @@ Partial Public Class frmConfig
                     Exit Sub
                 End If
                 'プロセスを開始できる引数
-                strPlaneFileDirectry = """" & strPlaneFilePath & """"
                 proInfo.FileName = strExeNameFull
-                proInfo.Arguments = strPlaneFileDirectry
+                proInfo.Arguments = """" & strPlaneFilePath & """"
                 proInfo.UseShellExecute = True
                 'プロセス起動
                 If IsUnReEncryptFile(strExtension) = False Then
@@ -273,8 +270,8 @@ Partial Public Class frmConfig
                 DeleteSetting("AutoCrypto", c_DecryptFilesSubKey, strPlaneFilePath)
                 MsgBox("ファイルの起動に失敗しました。")
             End If
-        Catch exNcl As Exception
-            MsgBox(exNcl.Message, MsgBoxStyle.Critical, "ファイル起動エラー")
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "ファイル起動エラー")
         End Try
     End Sub
 
@@ -298,7 +295,7 @@ Partial Public Class frmConfig
                     Return True
                 End If
             End If
-        Catch exNcl As Exception
+        Catch ex As Exception
             Return False
         End Try
     End Function
@@ -312,7 +309,7 @@ Partial Public Class frmConfig
             Else
                 Return False
             End If
-        Catch exNcl As Exception
+        Catch ex As Exception
             Return False
         End Try
     End Function
@@ -324,7 +321,7 @@ Partial Public Class frmConfig
             Else
                 Return False
             End If
-        Catch exNcl As Exception
+        Catch ex As Exception
             Return False
         End Try
     End Function
@@ -348,8 +345,8 @@ Partial Public Class frmConfig
             Else
                 Return ""
             End If
-        Catch exNcl As Exception
-            MsgBox(exNcl.ToString & exNcl.Message, MsgBoxStyle.Critical, "プロセスモジュール取得エラー")
+        Catch ex As Exception
+            MsgBox(ex.ToString & ex.Message, MsgBoxStyle.Critical, "プロセスモジュール取得エラー")
             Return ""
         End Try
     End Function
@@ -358,15 +355,12 @@ Partial Public Class frmConfig
         Try
             Dim stbExecutableName As New StringBuilder(1024)
             If FindExecutable(strPlaneFilePath, Nothing, stbExecutableName) > 32 Then
-                Dim strProcess As String = stbExecutableName.ToString
-
                 ' The extension is dropped because GetProcessesByName expects a name without .exe.
-                Dim strOnlyFileName As String = Path.GetFileNameWithoutExtension(strProcess)
-                Return strOnlyFileName
+                Return Path.GetFileNameWithoutExtension(stbExecutableName.ToString)
             Else
                 Return ""
             End If
-        Catch exNcl As Exception
+        Catch ex As Exception
             Return ""
         End Try
     End Function
@@ -377,8 +371,8 @@ Partial Public Class frmConfig
             ' An empty process list has UBound -1 and gives 0. An exception also leaves the result
             ' at 0.
             CountProcessModule = UBound(prsModule) + 1
-        Catch exNcl As Exception
-            MsgBox(exNcl.Message, MsgBoxStyle.Critical, "起動プロセスモジュール数取得エラー")
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "起動プロセスモジュール数取得エラー")
         End Try
     End Function
 
@@ -392,11 +386,11 @@ Partial Public Class frmConfig
                 strProccesingStatus = GetSetting("AutoCrypto", c_EncryptFilesSubKey, strEncryptedSourcePath, "")
                 If IsDate(strProccesingStatus) Then
                     If File.Exists(strEncryptedSourcePath) Then
-                        Dim dateNow As String = File.GetLastWriteTime(strEncryptedSourcePath)
+                        Dim strSourceWriteTime As String = File.GetLastWriteTime(strEncryptedSourcePath)
                         ' Both sides are strings in the current culture's date format at
                         ' whole-second precision. Any change to the encrypted source's write time
                         ' since DecryptOpen recorded it gives True.
-                        If strProccesingStatus <> dateNow Then
+                        If strProccesingStatus <> strSourceWriteTime Then
                             Return True
                         Else
                             Return False
@@ -415,25 +409,25 @@ Partial Public Class frmConfig
             Else
                 Return False
             End If
-        Catch exNcl As Exception
-            MsgBox(exNcl.Message, MsgBoxStyle.Critical, "最終更新日時によるファイル名変更判定エラー")
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "最終更新日時によるファイル名変更判定エラー")
             Return True
         End Try
     End Function
 
     Private Sub HoldTimeByFileSize(ByVal intFileSize As Integer)
         Try
-            Dim lngHoldTime As Integer = 0
-            Dim lngStartTime As Double = CInt(DateAndTime.Timer)
+            Dim intHoldTime As Integer = 0
+            Dim dblStartTime As Double = CInt(DateAndTime.Timer)
             ' The wait is intFileSize / 10,000,000 seconds, measured from a start time rounded to
             ' a whole second. For example, 50,000,000 bytes gives about 5 seconds. Timer counts
             ' seconds since midnight.
-            While DateAndTime.Timer - lngStartTime <= intFileSize / 10000000
+            While DateAndTime.Timer - dblStartTime <= intFileSize / 10000000
                 ' Timer starts again from 0 at midnight, so the start moves back by a day.
-                If DateAndTime.Timer < lngStartTime - 1 Then lngStartTime -= 86400
-                lngHoldTime += lngHoldTime
+                If DateAndTime.Timer < dblStartTime - 1 Then dblStartTime -= 86400
+                intHoldTime += intHoldTime
             End While
-        Catch exNcl As Exception
+        Catch ex As Exception
         End Try
     End Sub
 
@@ -444,13 +438,13 @@ Partial Public Class frmConfig
 
             strProccesingStatus = GetSetting("AutoCrypto", c_EncryptQueueSubKey, strFilePath, "")
             If IsDate(strProccesingStatus) Then
-                Dim dateNow As Date = File.GetLastWriteTime(strFilePath)
+                Dim dtmLastWrite As Date = File.GetLastWriteTime(strFilePath)
                 dateLastUpdate = strProccesingStatus
                 ' The file counts as unchanged when its write time is 0 to under 2 seconds after
                 ' the stored stamp. CStr drops fractions of a second, so a stamp of 10:00:00
                 ' matches a write time of 10:00:00.8, while a write at 10:00:03 counts as an
                 ' update. A stamp later than the write time also counts as an update.
-                If dateLastUpdate <= dateNow And dateLastUpdate > dateNow.AddSeconds(-2) Then
+                If dateLastUpdate <= dtmLastWrite And dateLastUpdate > dtmLastWrite.AddSeconds(-2) Then
                     Return False
                 Else
                     Return True
@@ -459,7 +453,7 @@ Partial Public Class frmConfig
                 Return True
             End If
 
-        Catch exNcl As Exception
+        Catch ex As Exception
             Return False
         End Try
     End Function
@@ -484,7 +478,7 @@ Partial Public Class frmConfig
 
             SetAttr(strFullPath, FileAttribute.Hidden)
             Return blnResult
-        Catch exNcl As Exception
+        Catch ex As Exception
         End Try
     End Function
 
@@ -509,11 +503,9 @@ Partial Public Class frmConfig
                 End If
             End If
 
-            Dim blnRemoveCompleted As Boolean = CryptDeleteProc(strFilePath, False)
-
             ' Queue entries are cleared only after removal succeeds, so a failed removal leaves
             ' the file listed in EncryptQueue and TransposeQueue.
-            If blnRemoveCompleted Then
+            If CryptDeleteProc(strFilePath, False) Then
                 If GetSetting("AutoCrypto", c_EncryptQueueSubKey, strFilePath, "") <> "" Then
                     DeleteSetting("AutoCrypto", c_EncryptQueueSubKey, strFilePath)
                 End If
@@ -524,7 +516,7 @@ Partial Public Class frmConfig
             Else
                 Return False
             End If
-        Catch exNcl As Exception
+        Catch ex As Exception
         End Try
     End Function
 
@@ -536,7 +528,7 @@ Partial Public Class frmConfig
                 ' The backup is deleted only if FileOverwright returns without throwing.
                 File.Delete(strBackUpFilePath)
             End If
-        Catch exNcl As Exception
+        Catch ex As Exception
         End Try
     End Sub
 
@@ -574,7 +566,7 @@ Partial Public Class frmConfig
             If intModuleCount > 0 Then Return False
 
             Return True
-        Catch exNcl As Exception
+        Catch ex As Exception
             Return True
         End Try
     End Function
@@ -602,7 +594,7 @@ Partial Public Class frmConfig
                 Return False
             End If
             Return True
-        Catch exNcl As Exception
+        Catch ex As Exception
             Return True
         End Try
     End Function
@@ -612,7 +604,6 @@ Partial Public Class frmConfig
         Dim strProccesingStatus As String
         Dim intModuleCount As Int32
         Dim strProcessModuleName As String
-        Dim blnModuleTerminate As Boolean = True
         Try
             strProccesingStatus = GetSetting("AutoCrypto", c_EncryptQueueSubKey, strFilePath, "")
             If IsDate(strProccesingStatus) Then
@@ -640,31 +631,31 @@ Partial Public Class frmConfig
             If intModuleCount > 0 Then Return False
 
             Return True
-        Catch exNcl As Exception
+        Catch ex As Exception
             Return False
         End Try
     End Function
 
     Private Sub TerminateProcess()
-        Dim blnDeleteSuccess As Boolean = True
+        Dim blnCanDelete As Boolean = True
         Try
             'ファイルが更新されていれば暗号化する
             If IsUpdatedPlaneFile(strPlaneFilePath, 0) Then
                 If EncryptPlaneFile(strPlaneFilePath) Then
                 Else
-                    blnDeleteSuccess = False
+                    blnCanDelete = False
                 End If
             End If
 
             If IsTerminateException(Path.GetExtension(strPlaneFilePath)) Then
                 'AccessとExcelだけは例外処理。各プロセスごとに判断する。
                 If IsExceptionModuleTerminated(strPlaneFilePath, False) = False Then
-                    blnDeleteSuccess = False
+                    blnCanDelete = False
                 End If
 
             End If
 
-            If blnDeleteSuccess Then
+            If blnCanDelete Then
 
                 DeletePlaneFile(strPlaneFilePath, True)
             Else
@@ -682,8 +673,8 @@ Partial Public Class frmConfig
             End If
             Me.WindowState = FormWindowState.Normal
             Me.Close()
-        Catch exNcl As Exception
-            MsgBox(exNcl.Message, MsgBoxStyle.Critical, "プロセス終了エラー")
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "プロセス終了エラー")
         End Try
     End Sub
 
