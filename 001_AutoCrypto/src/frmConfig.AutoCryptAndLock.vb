@@ -17,16 +17,14 @@ Partial Public Class frmConfig
 
             ' Both settings are comma-joined lists that pair by position, so a file name holding a
             ' comma would shift every later pairing.
-            Dim strFiles() As String = strAutoCryptFileData.Split(CChar(","))
-            Dim strKeys() As String = strAutoCryptKeyData.Split(CChar(","))
-            Dim intCount As Integer
+            Dim strFiles() As String = strAutoCryptFileData.Split(","c)
+            Dim strKeys() As String = strAutoCryptKeyData.Split(","c)
             Dim intCountList As Integer
             Dim intLenList As Integer
             Dim strFile As String
             intCountList = strFiles.Length
-            intCount = 0
             For intIdx As Integer = 0 To intCountList - 1
-                strFile = CStr(strFiles.GetValue(intIdx))
+                strFile = strFiles(intIdx)
                 intLenList = Len(strFile)
                 ' Registered names are matched as a prefix of the given name, and the first match
                 ' in list order wins. Mid returns the shorter string when the name is shorter than
@@ -53,13 +51,13 @@ Partial Public Class frmConfig
             '自動処理が指定されていなければ登録されていない
             If strAutoCryptFileData = "" Then Return False
 
-            Dim strFiles() As String = strAutoCryptFileData.Split(CChar(","))
+            Dim strFiles() As String = strAutoCryptFileData.Split(","c)
             '処理対象のデータ数を得る
             Dim intCountList As Integer = strFiles.Length
             Dim strFile As String
             '指定された自動処理ファイルと登録されたファイルを左から比較する
             For intIdx As Integer = 0 To intCountList - 1
-                strFile = CStr(strFiles.GetValue(intIdx))
+                strFile = strFiles(intIdx)
                 If IsDupeStringFromLeft(strFileName, strFile) Then Return True
             Next
             '指定されたファイル名は一致していない
@@ -73,7 +71,7 @@ Partial Public Class frmConfig
 
     '設定画面で暗号・復号を行うファイルを参照選択して設定する
     Private Sub btnFileRefer_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnFileRefer.Click
-        Dim iniFrom As Integer
+        Dim intFrom As Integer
         Dim intLen As Integer
         Dim dlgResult As System.Windows.Forms.DialogResult
         Dim strShortFileName As String
@@ -88,11 +86,11 @@ Partial Public Class frmConfig
                     If dlgResult = System.Windows.Forms.DialogResult.OK Then
                         strFullPath = .FileName
                         '右端からフォルダセパレータの位置を得て+1する
-                        iniFrom = InStrRev(strFullPath, Path.DirectorySeparatorChar) + 1
+                        intFrom = InStrRev(strFullPath, Path.DirectorySeparatorChar) + 1
                         '全体の文字長から開始位置を引いて+1する
-                        intLen = Len(strFullPath) - (iniFrom - 1)
+                        intLen = Len(strFullPath) - (intFrom - 1)
                         'ファイル名部分を取り出す
-                        strShortFileName = Mid(strFullPath, iniFrom, intLen)
+                        strShortFileName = Mid(strFullPath, intFrom, intLen)
                         If IsDupeAutoCryptFile(strShortFileName) = True Then
                             MsgBox(strShortFileName & "は登録済の自動処理と重複します。")
                             Return
@@ -195,7 +193,7 @@ Partial Public Class frmConfig
     Private Sub btnAutoCryptDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAutoCryptDelete.Click
         Dim strAutoCryptFile As String
         Dim strAutoCryptKey As String
-        Dim lstCrpt As ListViewItem
+        Dim itmAutoCrypt As ListViewItem
         Dim lstCryptItems As ListView.ListViewItemCollection
         Try
             If lstAutoCrypt.SelectedItems.Count = 0 Then
@@ -207,8 +205,8 @@ Partial Public Class frmConfig
                 strAutoCryptFile = ""
                 strAutoCryptKey = ""
                 lstCryptItems = lstAutoCrypt.Items
-                For Each lstCrpt In lstAutoCrypt.SelectedItems
-                    lstCryptItems.Remove(lstCrpt)
+                For Each itmAutoCrypt In lstAutoCrypt.SelectedItems
+                    lstCryptItems.Remove(itmAutoCrypt)
                 Next
 
                 ' With no rows left, both lists stay empty. This also keeps Mid from receiving a
@@ -219,9 +217,9 @@ Partial Public Class frmConfig
                 Else
                     ' Both lists are rebuilt from the remaining rows. Each key comes from
                     ' GetProperKeyFile by file name rather than from the row's subitem.
-                    For Each lstCrpt In lstAutoCrypt.Items
-                        strAutoCryptFile = strAutoCryptFile & lstCrpt.Text & ","
-                        strAutoCryptKey = strAutoCryptKey & GetProperKeyFile(lstCrpt.Text) & ","
+                    For Each itmAutoCrypt In lstAutoCrypt.Items
+                        strAutoCryptFile = strAutoCryptFile & itmAutoCrypt.Text & ","
+                        strAutoCryptKey = strAutoCryptKey & GetProperKeyFile(itmAutoCrypt.Text) & ","
                     Next
                     ' This drops the trailing comma, so "a,b," becomes "a,b".
                     strAutoCryptFile = Mid(strAutoCryptFile, 1, Len(strAutoCryptFile) - 1)
@@ -342,8 +340,8 @@ Partial Public Class frmConfig
         If File.Exists(strFullPath) Then
             ' For "C:\a\b.txt" the last "\" is at 5, so the first 4 characters "C:\a" are
             ' returned. Both helpers return "" when the file does not exist.
-            Dim iniSp As Integer = InStrRev(strFullPath, Path.DirectorySeparatorChar) - 1
-            Return Mid(strFullPath, 1, iniSp)
+            Dim intSepPos As Integer = InStrRev(strFullPath, Path.DirectorySeparatorChar) - 1
+            Return Mid(strFullPath, 1, intSepPos)
         End If
         Return ""
     End Function
@@ -471,8 +469,8 @@ Partial Public Class frmConfig
         strNaviDateTime = GetSubKeyValue(c_NaviTimeSubKey)
         If IsDate(strNaviDateTime) Then
             dteNaviDateTime = CDate(strNaviDateTime)
-            ' With intWaitTimeAfterDecryptFile at 30, a heartbeat 20 seconds old counts as
-            ' watching and one 31 seconds old does not.
+            ' With intWaitTimeAfterDecryptFile at 4, a heartbeat 4 seconds old counts as
+            ' watching and one 5 seconds old does not.
             If DateDiff(DateInterval.Second, dteNaviDateTime, Now) <= intWaitTimeAfterDecryptFile Then
                 Return True
             Else
@@ -537,12 +535,12 @@ Partial Public Class frmConfig
             If strWatchDrive <> "" Then
                 ' The Date default value marks "drive watch not paused"; any other value is the
                 ' time the pause began.
-                If dteDriveWatchStopTime <> #12:00:00 AM# Then
+                If dteDriveWatchStopTime <> Date.MinValue Then
                     ' The pause lasts intDriveWatchSleepTime seconds. Until then the Return skips
                     ' every later step, including the counter reset, so intCountSleep keeps rising
                     ' during the pause.
                     If DateDiff(DateInterval.Second, dteDriveWatchStopTime, Now) >= intDriveWatchSleepTime Then
-                        dteDriveWatchStopTime = #12:00:00 AM#
+                        dteDriveWatchStopTime = Date.MinValue
                         lblDriveWatchStop.Text = ""
                     Else
                         '監視が中止している間は何のチェックもしない
@@ -550,7 +548,7 @@ Partial Public Class frmConfig
                     End If
                 End If
                 ' The drive is only checked on ticks where the counter has reached
-                ' intCountDriveWatchSleep; with 5, that is every fifth tick.
+                ' intCountDriveWatchSleep; with 10, that is every tenth tick.
                 If intCountSleep >= intCountDriveWatchSleep Then
                     If Directory.Exists(strWatchDrive) Then
                         If IsDriveWatching() = False Then StartDriveWatch()
@@ -683,8 +681,7 @@ Partial Public Class frmConfig
 
     Private Sub cbxTempUseKey_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cbxTempUseKey.SelectedIndexChanged
         ' The selected key is saved immediately on every change.
-        Dim strKeyFileName As String = cbxTempUseKey.Text
-        strTempUseKey = strKeyFileName
+        strTempUseKey = cbxTempUseKey.Text
         SaveConfigALL()
     End Sub
 
@@ -714,7 +711,7 @@ Partial Public Class frmConfig
             strTransposeQueues = GetAllSettings("AutoCrypto", c_TransposeQueueSubKey)
             If Not strTransposeQueues Is Nothing Then
                 For intCount = 0 To UBound(strTransposeQueues)
-                    strTransposeQueue = CStr(strTransposeQueues(intCount, 0))
+                    strTransposeQueue = strTransposeQueues(intCount, 0)
                     strTemp = GetSetting("AutoCrypto", c_TransposeQueueSubKey, strTransposeQueue, _
                             "")
                     If strTemp = strFilePath Then
@@ -742,7 +739,7 @@ Partial Public Class frmConfig
             strQueueFiles = GetAllSettings("AutoCrypto", c_DecryptFilesSubKey)
             If Not strQueueFiles Is Nothing Then
                 For intCount = 0 To UBound(strQueueFiles)
-                    strQueueFile = CStr(strQueueFiles(intCount, 0))
+                    strQueueFile = strQueueFiles(intCount, 0)
                     ' Entries whose file is gone are removed; PauseWatch is called for files that
                     ' still exist.
                     If Not File.Exists(strQueueFile) Then
@@ -769,7 +766,7 @@ Partial Public Class frmConfig
             strQueueFiles = GetAllSettings("AutoCrypto", c_EncryptFilesSubKey)
             If Not strQueueFiles Is Nothing Then
                 For intCount = 0 To UBound(strQueueFiles)
-                    strQueueFile = CStr(strQueueFiles(intCount, 0))
+                    strQueueFile = strQueueFiles(intCount, 0)
                     ' An entry is removed if its encrypted file is gone, if its decrypted file is
                     ' gone (treated as cancelled), or if it is already recorded in the encrypt
                     ' queue.
@@ -800,7 +797,7 @@ Partial Public Class frmConfig
             strTransposeQueues = GetAllSettings("AutoCrypto", c_TransposeQueueSubKey)
             If Not strTransposeQueues Is Nothing Then
                 For intCount = 0 To UBound(strTransposeQueues)
-                    strTransposeQueue = CStr(strTransposeQueues(intCount, 0))
+                    strTransposeQueue = strTransposeQueues(intCount, 0)
                     ' Temporary-storage entries are keyed by file path and removed once that file
                     ' no longer exists.
                     If Not File.Exists(strTransposeQueue) Then

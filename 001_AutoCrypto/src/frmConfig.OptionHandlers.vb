@@ -253,12 +253,12 @@ Partial Public Class frmConfig
             ' the wait is not exact. For example, Timer 100.6 gives start 101, and WaitSeconds(2)
             ' ends once Timer passes 103, after about 2.4 s. Timer 100.4 gives start 100, ending
             ' after about 1.6 s.
-            Dim sngStartTime As Double = CInt(DateAndTime.Timer)
+            Dim dblStartTime As Double = CInt(DateAndTime.Timer)
             ' This is a busy loop on the calling thread with no message pumping, so a form calling
             ' it stays unresponsive for the whole wait.
-            Do Until DateAndTime.Timer - sngStartTime > intWaitSecond
+            Do Until DateAndTime.Timer - dblStartTime > intWaitSecond
                 ' Timer starts again from 0 at midnight, so the start moves back by a day.
-                If DateAndTime.Timer < sngStartTime - 1 Then sngStartTime -= 86400
+                If DateAndTime.Timer < dblStartTime - 1 Then dblStartTime -= 86400
                 intDummy = intDummy + intDummy
             Loop
             Return True
@@ -296,7 +296,7 @@ Partial Public Class frmConfig
     End Sub
 
     Private Sub btnConfigPassword_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnConfigPassword.Click
-        Dim newConfigPassword As New frmPassword
+        Dim pdlgPassword As New frmPassword
 
         ' While both passwords are equal, setting a config password here splits it from the user
         ' password.
@@ -307,13 +307,13 @@ Partial Public Class frmConfig
             End If
         End If
 
-        newConfigPassword.Text = "AutoCrypto_設定パスワード変更"
-        newConfigPassword.ShowDialog()
+        pdlgPassword.Text = "AutoCrypto_設定パスワード変更"
+        pdlgPassword.ShowDialog()
 
         ' The text is read before Dispose. An empty result leaves the password unchanged.
-        Dim strPassword As String = newConfigPassword.tbxPasswordCheck.Text()
+        Dim strPassword As String = pdlgPassword.tbxPasswordCheck.Text()
 
-        newConfigPassword.Dispose()
+        pdlgPassword.Dispose()
 
         If strPassword <> "" Then
             strConfigPassword = strPassword
@@ -322,7 +322,7 @@ Partial Public Class frmConfig
     End Sub
 
     Private Sub btnUserPassword_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnUserPassword.Click
-        Dim newUserPassword As New frmPassword
+        Dim pdlgPassword As New frmPassword
         Try
             ' User authentication is asked only when the passwords are split.
             If strConfigPassword <> strUserPassword Then
@@ -331,12 +331,12 @@ Partial Public Class frmConfig
                 End If
             End If
 
-            newUserPassword.Text = "AutoCrypto_ユーザーパスワード変更"
-            newUserPassword.ShowDialog()
+            pdlgPassword.Text = "AutoCrypto_ユーザーパスワード変更"
+            pdlgPassword.ShowDialog()
 
-            Dim strPassword As String = newUserPassword.tbxPasswordCheck.Text()
+            Dim strPassword As String = pdlgPassword.tbxPasswordCheck.Text()
 
-            newUserPassword.Dispose()
+            pdlgPassword.Dispose()
 
             If strPassword <> "" Then
                 ' A shared password is changed in both fields so the two stay equal. A split one
@@ -477,7 +477,7 @@ Partial Public Class frmConfig
     End Sub
 
     Private Sub btnConfigBakUp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnConfigBakUp.Click
-        Dim myResult As DialogResult
+        Dim dlgResult As DialogResult
         Dim strSaveTo As String
 
         Try
@@ -489,12 +489,12 @@ Partial Public Class frmConfig
                     'エクスポート時のデフォルトファイル名
                     .FileName = Path.GetFileName(strConfigFile)
                     ' The settings are saved first so the backup holds the current values.
-                    myResult = .ShowDialog()
+                    dlgResult = .ShowDialog()
                     '保存先を記録
                     If .FileName <> "" Then
                         ' A cancelled dialog leaves FileName set to the default, so the OK result
                         ' is what decides the copy.
-                        If myResult = Windows.Forms.DialogResult.OK Then
+                        If dlgResult = Windows.Forms.DialogResult.OK Then
                             strSaveTo = .FileName
                             ' An existing file at the target is overwritten.
                             File.Copy(strConfigFile, strSaveTo, True)

@@ -7,13 +7,6 @@ Imports System.IO
 Partial Public Class frmConfig
     Inherits System.Windows.Forms.Form
 
-#Region "クラスレベル変数定義"
-
-#End Region
-
-#Region "コントロール"
-#End Region
-
 #Region "共通鍵エクスポート"
     Private Sub btnExportKey_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnExportKey.Click
         Try
@@ -22,7 +15,7 @@ Partial Public Class frmConfig
             Dim strPubKey As String '公開鍵名
             Dim strPassword As String   '共通鍵パスワード
             Dim strFileName As String   '出力する鍵のパス
-            Dim dlgFileDel As DialogResult  '出力する鍵と同名のファイルが存在した場合に削除するかどうか問い合わせた結果を保存
+            Dim dlgFileRst As DialogResult  '保存先を選ぶダイアログの結果
 
             If lstKeyList.SelectedItems.Count = 0 Then
                 MsgBox("エクスポートする共通鍵を選択して下さい")
@@ -41,22 +34,22 @@ Partial Public Class frmConfig
                 strPubKey = itmTmp.Text
             Next
 
-            ' Style 1 is OK/Cancel; only OK continues.
+            ' Only OK continues.
             If MsgBox("共通鍵：" & strKey & "を" & vbCrLf & _
                 "公開鍵：" & strPubKey & "で暗号化して" & vbCrLf & _
-                "エクスポートします。よろしいですか？", 1, Me.Text) = MsgBoxResult.Ok Then
+                "エクスポートします。よろしいですか？", MsgBoxStyle.OkCancel, Me.Text) = MsgBoxResult.Ok Then
 
                 With sdlgExportKey
                     .FileName = strKey
                     .DefaultExt = "dat"
-                    dlgFileDel = .ShowDialog()
+                    dlgFileRst = .ShowDialog()
 
                     ' Both a file name and an OK result are needed; cancelling skips the export.
                     If Not .FileName = "" Then
-                        If dlgFileDel = DialogResult.OK Then
+                        If dlgFileRst = DialogResult.OK Then
                             ' Shared key files sit in the key ring folder under the bare key name,
                             ' with no extension.
-                            strCurrentKeyPath = strKeyRing & System.IO.Path.DirectorySeparatorChar & strKey
+                            strCurrentKeyPath = strKeyRing & Path.DirectorySeparatorChar & strKey
                             If File.Exists(strCurrentKeyPath) Then  '共通鍵の存在確認
                                 ' Leading and trailing spaces of the stored password are ignored.
                                 strPassword = Trim(GetProperPassword(strKey))    '共通鍵のパスワード取得
@@ -230,8 +223,7 @@ Partial Public Class frmConfig
 
             If chkPubKeyFile.Checked Then
                 strEntry = "外部の公開鍵をインポートする場合は、ファイルを指定して下さい。"
-                ' Style 4 is Yes/No.
-                If MsgBox(strEntry & vbCrLf & vbCrLf & "公開鍵をインポートしますか?", 4, Me.Text) = MsgBoxResult.Yes Then
+                If MsgBox(strEntry & vbCrLf & vbCrLf & "公開鍵をインポートしますか?", MsgBoxStyle.YesNo, Me.Text) = MsgBoxResult.Yes Then
                     ' Loops until a key is registered or the user declines a retry; a failed
                     ' registration reopens the file dialog without asking.
                     Do Until blnDone
@@ -243,7 +235,7 @@ Partial Public Class frmConfig
                             End If
                         Else
                             strEntry = "再試行しますか?"
-                            If MsgBox(strEntry, 4, Me.Text) = MsgBoxResult.Yes Then
+                            If MsgBox(strEntry, MsgBoxStyle.YesNo, Me.Text) = MsgBoxResult.Yes Then
                                 blnDone = False
                             Else
                                 blnDone = True
@@ -253,7 +245,7 @@ Partial Public Class frmConfig
                 End If
             Else
                 strEntry = "クリップボードに公開鍵がコピーされていればインポートすることができます。"
-                If MsgBox(strEntry & vbCrLf & vbCrLf & "公開鍵をクリップボードからインポートしますか?", 4, Me.Text) = MsgBoxResult.Yes Then
+                If MsgBox(strEntry & vbCrLf & vbCrLf & "公開鍵をクリップボードからインポートしますか?", MsgBoxStyle.YesNo, Me.Text) = MsgBoxResult.Yes Then
                     If GetExPubKey(False) Then
                         If RegistExPubKey() Then
                             blnDone = True
@@ -262,7 +254,7 @@ Partial Public Class frmConfig
                         End If
                     Else
                         strEntry = "再試行しますか?"
-                        If MsgBox(strEntry, 4, Me.Text) = MsgBoxResult.Yes Then
+                        If MsgBox(strEntry, MsgBoxStyle.YesNo, Me.Text) = MsgBoxResult.Yes Then
                             blnDone = False
                         Else
                             blnDone = True
@@ -322,7 +314,7 @@ Partial Public Class frmConfig
 
             ' Yes exports the user's own key from its RSA container; No goes on to export the
             ' selected imported key.
-            If MsgBox("あなたの公開鍵をエクスポートしますか？", 4, Me.Text) = MsgBoxResult.Yes Then
+            If MsgBox("あなたの公開鍵をエクスポートしますか？", MsgBoxStyle.YesNo, Me.Text) = MsgBoxResult.Yes Then
                 strExContainerName = strContainerName
                 strXMLPubKey = clsRSAKey.GetRSAPublicKeyFromContainer(strExContainerName)
                 If strXMLPubKey = "" Then
@@ -337,7 +329,7 @@ Partial Public Class frmConfig
                     For Each itmTmp In lstPubKeyList.SelectedItems
                         strExContainerName = itmTmp.Text
                     Next
-                    If MsgBox("公開鍵'" & strExContainerName & "'をエクスポートしますか", 4) = MsgBoxResult.Yes Then
+                    If MsgBox("公開鍵'" & strExContainerName & "'をエクスポートしますか", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                         strXMLPubKey = GetProperPubKeyXML(strExContainerName)
                         If strXMLPubKey = "" Then
                             MsgBox("公開鍵を取得できません")
@@ -371,14 +363,10 @@ Partial Public Class frmConfig
         Dim intMaxIndex As Integer
         Dim strPubKeyName() As String
         Dim strPubKeyDetail() As String
-        Dim strNameTmp As String
-        Dim strDtlTmp As String
 
         Try
-            strNameTmp = strPubKeyNameData
-            strPubKeyName = Split(strNameTmp, ",")
-            strDtlTmp = strPubKeyDetailData
-            strPubKeyDetail = Split(strDtlTmp, ",")
+            strPubKeyName = Split(strPubKeyNameData, ",")
+            strPubKeyDetail = Split(strPubKeyDetailData, ",")
             intMaxIndex = strPubKeyName.Length
 
             For intCnt = 0 To intMaxIndex - 1
@@ -403,14 +391,10 @@ Partial Public Class frmConfig
         Dim intMaxIndex As Integer
         Dim strPubKeyName() As String
         Dim strPubKeyXML() As String
-        Dim strNameTmp As String
-        Dim strXMLTmp As String
 
         Try
-            strNameTmp = strPubKeyNameData
-            strPubKeyName = Split(strNameTmp, ",")
-            strXMLTmp = strPubKeyXMLData
-            strPubKeyXML = Split(strXMLTmp, ",")
+            strPubKeyName = Split(strPubKeyNameData, ",")
+            strPubKeyXML = Split(strPubKeyXMLData, ",")
             intMaxIndex = strPubKeyName.Length
 
             For intCnt = 0 To intMaxIndex - 1
@@ -439,7 +423,7 @@ Partial Public Class frmConfig
                 Exit Sub
             End If
 
-            If MsgBox("選択した公開鍵を削除しますか?", 4, Me.Text) = MsgBoxResult.Yes Then
+            If MsgBox("選択した公開鍵を削除しますか?", MsgBoxStyle.YesNo, Me.Text) = MsgBoxResult.Yes Then
                 strPubKeyName = ""
                 strPubKeyDetail = ""
                 strPubKeyXML = ""
@@ -493,23 +477,21 @@ Partial Public Class frmConfig
             Dim strName As String
             Dim strDetail As String
             Dim strXML As String
-            Dim drsDlgRst As Integer
+            Dim intClosingMode As Integer
 
             If lstPubKeyList.SelectedItems.Count = 0 Then
                 MsgBox("公開鍵を選択して下さい")
                 Exit Sub
             End If
 
-            If MsgBox("選択した公開鍵の名前と詳細を変更しますか?", 4, Me.Text) = MsgBoxResult.Yes Then
+            If MsgBox("選択した公開鍵の名前と詳細を変更しますか?", MsgBoxStyle.YesNo, Me.Text) = MsgBoxResult.Yes Then
                 pdlgPassword = New frmPassword()
                 pdlgPassword.Text = "AutoCrypto_公開鍵登録変更"
-                With lstPubKeyList.Items
-                    For Each itmTmp In lstPubKeyList.SelectedItems
-                        strPubKeyName = itmTmp.Text
-                        strPubKeyDetail = GetProperPubKeyDetail(itmTmp.Text)
-                        strPubKeyXML = GetProperPubKeyXML(itmTmp.Text)
-                    Next
-                End With
+                For Each itmTmp In lstPubKeyList.SelectedItems
+                    strPubKeyName = itmTmp.Text
+                    strPubKeyDetail = GetProperPubKeyDetail(itmTmp.Text)
+                    strPubKeyXML = GetProperPubKeyXML(itmTmp.Text)
+                Next
 
                 pdlgPassword.tbxPassword.Text = strPubKeyName
                 pdlgPassword.tbxPasswordCheck.Text = strPubKeyDetail
@@ -519,11 +501,11 @@ Partial Public Class frmConfig
                 pdlgPassword.ShowDialog()
                 strName = pdlgPassword.tbxPassword.Text
                 strDetail = pdlgPassword.tbxPasswordCheck.Text
-                drsDlgRst = pdlgPassword.intClosingMode
+                intClosingMode = pdlgPassword.intClosingMode
                 pdlgPassword.Dispose()
 
                 'リスト書き換え
-                If drsDlgRst = 1 Then
+                If intClosingMode = 1 Then
                     strPubKeyName = ""
                     strPubKeyDetail = ""
                     strPubKeyXML = ""
@@ -575,7 +557,7 @@ Partial Public Class frmConfig
         ' more; this check ends that call without a second prompt.
         If strDefaultKey = cbxDefaultKey.Text Then Exit Sub
 
-        If MsgBox("通常使用する鍵を変更しますか？", 4, Me.Text) = MsgBoxResult.Yes Then
+        If MsgBox("通常使用する鍵を変更しますか？", MsgBoxStyle.YesNo, Me.Text) = MsgBoxResult.Yes Then
             strDefaultKey = cbxDefaultKey.Text
             blnConfigChanged = True
         Else
@@ -600,17 +582,15 @@ Partial Public Class frmConfig
                 intCntTmp = Len(strPwdTmp)
             Loop
 
-            strPwdTmp = Mid(strPwdTmp, 1, intPwdLength)
-
-            Return strPwdTmp
+            Return Mid(strPwdTmp, 1, intPwdLength)
         Catch ex As Exception
 
         End Try
     End Function
 
     Private Function GenerateRandomChar() As String
-        Dim intRndTmp(16) As Byte
-        Dim intTmp As Byte
+        Dim bytRndTmp(16) As Byte
+        Dim bytTmp As Byte
         Dim intCharCodeTmp As Integer
         Dim csrRndData As RandomNumberGenerator
         Dim strPwdTmp As String
@@ -619,14 +599,14 @@ Partial Public Class frmConfig
             strPwdTmp = ""
             csrRndData = RandomNumberGenerator.Create()
             ' Fills 17 bytes per call (indexes 0 to 16).
-            csrRndData.GetBytes(intRndTmp)
+            csrRndData.GetBytes(bytRndTmp)
 
             ' Bytes outside 0-9, A-Z and a-z are discarded rather than mapped, so each of the 62
             ' characters stays equally likely; 62 of 256 values pass, about 4 characters per call,
             ' and a call may return "".
-            For Each intTmp In intRndTmp
-                If Not intTmp = 0 Then
-                    intCharCodeTmp = CInt(intTmp)
+            For Each bytTmp In bytRndTmp
+                If Not bytTmp = 0 Then
+                    intCharCodeTmp = bytTmp
                     If IsValidCharCode(intCharCodeTmp) Then
                         strPwdTmp = strPwdTmp & Chr(intCharCodeTmp)
                     End If

@@ -138,14 +138,12 @@ Partial Public Class frmConfig
 	Public Function IsTopOfOpenQueue(ByVal strFilePath As String) As Boolean
 		Try
 			Dim AllSettings(,) As String
-			Dim Index As Integer
 			Dim TopFilePath As String
 			' Unlike GetOpenQueueOrder, this does not sweep first, so the top entry may be one
 			' older than 10 seconds. An empty queue or an error leaves the default False.
 			AllSettings = GetAllSettings("AutoCrypto", c_OpenQueueSubKey)
 			If Not AllSettings Is Nothing Then
-				Index = 0
-				TopFilePath = AllSettings(Index, 0)
+				TopFilePath = AllSettings(0, 0)
 				If TopFilePath = strFilePath Then
 					IsTopOfOpenQueue = True
 				Else
@@ -211,7 +209,6 @@ Partial Public Class frmConfig
 
 	Public Function CountEncryptQueue() As Integer
 		' 暗号化キューの件数を種類に関係なくカウントする
-		Dim blnFileExist As Boolean = False
 		Dim i, Count As Integer
 		Dim dteEncryptTime As DateTime
 		Count = 0
@@ -241,7 +238,6 @@ Partial Public Class frmConfig
 
 	Public Function CountSimulEncryptQueue(ByVal strExtension As String) As Integer
 		' 暗号化キューに変換元と同じ拡張子を持つものがどれだけあるか数える
-		Dim blnFileExist As Boolean = False
 		Dim i, Count As Integer
 		Dim dteEncryptTime As DateTime
 		Count = 0
@@ -359,7 +355,7 @@ Partial Public Class frmConfig
 		End Try
 	End Sub
 
-	Private Sub ValueDeleteFilesSubKey(ByVal strFilesSubKey As String, ByVal strValueName As String)
+	Private Sub DeleteFilesSubKeyValue(ByVal strFilesSubKey As String, ByVal strValueName As String)
 		' ファイルサブキー値削除
 		Dim SubKey As RegistryKey
 		Try
@@ -402,7 +398,7 @@ Partial Public Class frmConfig
 		End Try
 	End Sub
 
-	Private Function GetSubKeyValue(ByVal SubKeyName As String) As String
+	Private Function GetSubKeyValue(ByVal strValueName As String) As String
 		' サブキー値取得
 		Dim SubKey As RegistryKey
 		Dim SubKeyValue As String
@@ -412,7 +408,7 @@ Partial Public Class frmConfig
 				With SubKey
 					' GetValue returns Nothing for a missing value, so callers can get Nothing
 					' here instead of "" when the key exists.
-					SubKeyValue = .GetValue(SubKeyName)
+					SubKeyValue = .GetValue(strValueName)
 					.Close()
 				End With
 			Else
@@ -455,7 +451,7 @@ Partial Public Class frmConfig
 			MsgBox(ex.Message, MsgBoxStyle.Critical, "ファイルサブキー名検索エラー")
 		End Try
 	End Function
-	Private Function GetFilesSubKeyValue(ByVal strFilesSubKey As String, ByVal SubKeyName As String) As String
+	Private Function GetFilesSubKeyValue(ByVal strFilesSubKey As String, ByVal strValueName As String) As String
 		' ファイルサブキー値取得
 		Dim SubKey As RegistryKey
 		Dim SubKeyValue As String
@@ -463,7 +459,7 @@ Partial Public Class frmConfig
 			SubKey = OpenSubKey(strFilesSubKey, False)
 			If Not SubKey Is Nothing Then
 				With SubKey
-					SubKeyValue = .GetValue(SubKeyName)
+					SubKeyValue = .GetValue(strValueName)
 					.Close()
 				End With
 			Else
@@ -476,14 +472,14 @@ Partial Public Class frmConfig
 		End Try
 	End Function
 
-	Private Sub SetSubKeyValue(ByVal SubKeyName As String, ByVal SubKeyValue As String)
+	Private Sub SetSubKeyValue(ByVal strValueName As String, ByVal SubKeyValue As String)
 		' サブキー値設定
 		Dim SubKey As RegistryKey
 		Try
 			SubKey = OpenSubKey(c_SubKey, True)
 			If Not SubKey Is Nothing Then
 				With SubKey
-					.SetValue(SubKeyName, SubKeyValue)
+					.SetValue(strValueName, SubKeyValue)
 					.Close()
 				End With
 			End If
@@ -492,7 +488,7 @@ Partial Public Class frmConfig
 		End Try
 	End Sub
 
-	Private Sub SetFilesSubKeyValue(ByVal strFilesSubKey As String, ByVal SubKeyName As String, ByVal SubKeyValue As String)
+	Private Sub SetFilesSubKeyValue(ByVal strFilesSubKey As String, ByVal strValueName As String, ByVal SubKeyValue As String)
 		' ファイルサブキー値設定
 		Dim SubKey As RegistryKey
 		Try
@@ -504,7 +500,7 @@ Partial Public Class frmConfig
 				SubKey = OpenSubKey(strFilesSubKey, True)
 			End If
 			With SubKey
-				.SetValue(SubKeyName, SubKeyValue)
+				.SetValue(strValueName, SubKeyValue)
 				.Close()
 			End With
 		Catch ex As System.Exception
@@ -532,12 +528,10 @@ Partial Public Class frmConfig
 
 	Private Function OpenSubKey(ByVal SubKey As String, ByVal Writable As Boolean) As RegistryKey
 		' サブキーオープン
-		Dim oSubKey As RegistryKey
 		Try
 			' Returns Nothing when the key is missing, or after the error box if opening fails.
 			' The caller must Close a returned key.
-			oSubKey = Registry.CurrentUser.OpenSubKey(SubKey, Writable)
-			OpenSubKey = oSubKey
+			OpenSubKey = Registry.CurrentUser.OpenSubKey(SubKey, Writable)
 		Catch ex As System.Exception
 			MsgBox(ex.Message, MsgBoxStyle.Critical, "サブキーオープンエラー")
 		End Try

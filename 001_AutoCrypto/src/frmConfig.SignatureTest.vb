@@ -23,13 +23,12 @@ Partial Public Class frmConfig
         bytInputText(14) = 15
         bytInputText(15) = 15
 
-        Dim bytBox1 As Byte() = bytInputText
         Dim SHAHashGenerator As New SHA1CryptoServiceProvider
-        Dim bytHash1 As Byte() = SHAHashGenerator.ComputeHash(bytBox1)
+        Dim bytHash1 As Byte() = SHAHashGenerator.ComputeHash(bytInputText)
         MsgBox(ByteArrayToString(bytHash1))
 
-        ' ReDim allocates a new array, so bytBox1 keeps the first block; the two blocks differ
-        ' only in the last byte (15 versus 16).
+        ' ReDim allocates a new array for the second block; the two blocks differ only in the
+        ' last byte (15 versus 16).
         ReDim bytInputText(15)
         bytInputText(0) = 1
         bytInputText(1) = 2
@@ -48,10 +47,9 @@ Partial Public Class frmConfig
         bytInputText(14) = 15
         bytInputText(15) = 16
 
-        Dim bytBox2 As Byte() = bytInputText
         Dim isSame As Boolean = False
         Dim SHAHashGenerator2 As New SHA1CryptoServiceProvider
-        Dim bytHash2 As Byte() = SHAHashGenerator2.ComputeHash(bytBox2)
+        Dim bytHash2 As Byte() = SHAHashGenerator2.ComputeHash(bytInputText)
         MsgBox(ByteArrayToString(bytHash2))
 
         'check to see the hash strings are the same
@@ -68,15 +66,14 @@ Partial Public Class frmConfig
             End If
         End If
 
-        Dim signedHashValue As [Byte]() = GetSignedHashValue(bytHash2)
+        Dim signedHashValue As Byte() = GetSignedHashValue(bytHash2)
 
         ' The signature is made over bytHash2 but checked against bytHash1, so it verifies only
         ' when the two hashes are equal.
         If VerifySignature(bytHash1, signedHashValue) Then
             Return isSame
         Else
-            ' Nothing converts to False for a Boolean return, so a failed check returns False.
-            Return Nothing
+            Return False
         End If
     End Function
     Private Function ByteArrayToString(ByVal arrInput() As Byte) As String
@@ -112,11 +109,11 @@ Partial Public Class frmConfig
             Dim csp As New CspParameters
             csp.KeyContainerName = strContainerName
             Dim signer As New RSACryptoServiceProvider(csp)
-            Dim formatter As New RSAPKCS1SignatureDeformatter(signer)
+            Dim deformatter As New RSAPKCS1SignatureDeformatter(signer)
 
-            formatter.SetHashAlgorithm("SHA1")
+            deformatter.SetHashAlgorithm("SHA1")
 
-            If formatter.VerifySignature(bytHashValue, bytSignedHashValue) Then
+            If deformatter.VerifySignature(bytHashValue, bytSignedHashValue) Then
                 MsgBox("The signature is valid.")
                 Return True
             Else
