@@ -371,15 +371,7 @@ Partial Public Class frmConfig
             ' Paths on A:\ spin for about five seconds of DateAndTime.Timer before the other
             ' checks, blocking the calling thread.
             If Mid(strOriginalFile, 1, 3) = "A:\" Then
-                Dim intWaitCount As Integer
-                intWaitCount = 0
-                Dim intSaveTimer As Integer
-                intSaveTimer = CInt(DateAndTime.Timer)
-                While DateAndTime.Timer - intSaveTimer <= 5
-                    ' Timer starts again from 0 at midnight, so the start moves back by a day.
-                    If DateAndTime.Timer < intSaveTimer - 1 Then intSaveTimer -= 86400
-                    intWaitCount = intWaitCount + intWaitCount
-                End While
+                WaitSeconds(5)
             End If
 
             strFileName = GetFileNameByFullPath(strOriginalFile)
